@@ -1,7 +1,7 @@
 Public Class CConfig
 
-    Public Shared SavedKeyApplicationSetting As String = "YOUR_SETTINGS_KEY_BASE64"
-    Public Shared SavedIVApplicationSetting As String = "YOUR_SETTINGS_IV_BASE64"
+    Public Shared SavedKeyApplicationSetting As String = "Vf7XM5hX/WmmAEwGtWmo92Iif030zDClzFZINgrsMD4="
+    Public Shared SavedIVApplicationSetting As String = "lwzk1KQ1poJOhDKZJEQ3Aw=="
 
     Public Shared Function GetApplicationConfigHT(ByVal Path As String) As Hashtable
         Dim Hashtable As New Hashtable

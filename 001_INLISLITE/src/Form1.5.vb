@@ -36,11 +36,11 @@ Partial Public Class Form1
             Dim MarcRecord As Record = Nothing
             Select Case "LOC"
                 Case "VELNEDOR"
-                    MarcRecord = MarcConverter.ConvertAsRecord(MARC, "^", "$", MarcConverter.MARCFORMAT.ISOStandard)
+                    MarcRecord = MarcConverter.ConvertAsRecord(MARC, "^", "$", MarcConverter.MARCFORMAT.VELNEDOR)
                 Case "LOC"
                     ' Reads the INLIS-format text using character 30 as the field terminator and
                     ' character 31 as the subfield delimiter, as in ISO 2709 MARC.
-                    MarcRecord = MarcConverter.ConvertAsRecord(MARC, Char.ConvertFromUtf32(30), Char.ConvertFromUtf32(31), MarcConverter.MARCFORMAT.INLIS)
+                    MarcRecord = MarcConverter.ConvertAsRecord(MARC, Char.ConvertFromUtf32(30), Char.ConvertFromUtf32(31), MarcConverter.MARCFORMAT.LOC)
             End Select
             Return MarcRecord
         Catch ex As Exception
@@ -127,13 +127,13 @@ Partial Public Class Form1
                         If String.IsNullOrEmpty(MARC) Then Continue For
 
                         ' Source MARC uses "^" between fields and "$" before subfield codes.
-                        Dim m = Record.ConvertAsRecord(MARC, "^", "$", MarcConverter.MARCFORMAT.ISOStandard)
+                        Dim m = Record.ConvertAsRecord(MARC, "^", "$", MarcConverter.MARCFORMAT.VELNEDOR)
                         If m Is Nothing Then Continue For
 
                         Dim Leader As New RecordFactory.ListLeader
-                        Catalog.SetLeaderValue(Leader, False, WorksheetID)
+                        MarcConverter.SetLeaderValue(Leader, False, WorksheetID)
 
-                        Dim MARCLOC As String = Record.ConvertAsMARC(Leader, m, MarcConverter.MARCFORMAT.INLIS, WorksheetID)
+                        Dim MARCLOC As String = Record.ConvertAsMARC(Leader, m, MarcConverter.MARCFORMAT.LOC, WorksheetID)
 
                         CTwo.Clear()
                         CTwo.Add("MARC_LOC", MARCLOC)
@@ -419,7 +419,7 @@ Partial Public Class Form1
                 If ExecInsertOrUpdate("catalogs", CTwo, CCommand.InsertOrUpdate.Insert, "") Then
                     '''Inserting Subfields
 
-                    Dim m = Record.ConvertAsRecord(MARCLOC, Char.ConvertFromUtf32(30), Char.ConvertFromUtf32(31), MarcConverter.MARCFORMAT.INLIS)
+                    Dim m = Record.ConvertAsRecord(MARCLOC, Char.ConvertFromUtf32(30), Char.ConvertFromUtf32(31), MarcConverter.MARCFORMAT.LOC)
                     ' The catalog row stays inserted but gets no fields and is not counted.
                     ' Continue For also skips the status update at the end of the loop.
                     If m Is Nothing Then
@@ -547,14 +547,14 @@ Partial Public Class Form1
         If String.IsNullOrEmpty(MARC) Then Return ""
 
         Dim Record As MarcConverter = New MarcConverter
-        Dim m = Record.ConvertAsRecord(MARC, "^", "$", MarcConverter.MARCFORMAT.ISOStandard)
+        Dim m = Record.ConvertAsRecord(MARC, "^", "$", MarcConverter.MARCFORMAT.VELNEDOR)
         If m Is Nothing Then Return ""
 
         Dim UpdateCols As New CTwoArraylist
         Dim Leader As New RecordFactory.ListLeader
-        Catalog.SetLeaderValue(Leader, False, WorksheetID)
+        MarcConverter.SetLeaderValue(Leader, False, WorksheetID)
 
-        Dim MARCLOC As String = Record.ConvertAsMARC(Leader, m, MarcConverter.MARCFORMAT.INLIS, WorksheetID)
+        Dim MARCLOC As String = Record.ConvertAsMARC(Leader, m, MarcConverter.MARCFORMAT.LOC, WorksheetID)
 
         UpdateCols.Clear()
         UpdateCols.Add("MARC_LOC", MARCLOC)

@@ -557,10 +557,10 @@ Partial Public Class Form1
                         Dim ldr As New MARC.RecordFactory.ListLeader
                         ' The leader is built from the template of the chosen worksheet, so
                         ' WorksheetID must name a worksheet.
-                        Catalog.SetLeaderValue(ldr, False, CInt(WorksheetID))
+                        MARC.MarcConverter.SetLeaderValue(ldr, False, CInt(WorksheetID))
 
                         'konversi dari array list ke Marc
-                        strLOC = mConv.ConvertAsMARC(ldr, marcRuas, marcData, MARC.MarcConverter.MARCFORMAT.MARC21, CInt(WorksheetID))
+                        strLOC = mConv.ConvertAsMARC(ldr, marcRuas, marcData, MARC.MarcConverter.MARCFORMAT.LOC, CInt(WorksheetID))
 
                         'tulis katalog baru
                         AHTCat.Clear()

@@ -57,7 +57,7 @@ Partial Public Class Form1
         If Not String.IsNullOrEmpty(marcLOC) Then
 
             ' 0x1E and 0x1F are the ISO 2709 field terminator and subfield delimiter.
-            Dim rec As MARC.Record = mc.ConvertAsRecord(marcLOC, Char.ConvertFromUtf32(&H1E), Char.ConvertFromUtf32(&H1F), MARC.MarcConverter.MARCFORMAT.ISO2709)
+            Dim rec As MARC.Record = mc.ConvertAsRecord(marcLOC, Char.ConvertFromUtf32(&H1E), Char.ConvertFromUtf32(&H1F), MARC.MarcConverter.MARCFORMAT.LOC)
             Dim ctrlFields As IList(Of MARC.ControlField) = rec.ControlField
             Dim varFields As IList(Of MARC.VariableField) = rec.VariableField
             Dim varField As New MARC.VariableField()
@@ -87,9 +87,9 @@ Partial Public Class Form1
                 ' update catalog
                 Dim ldr As New MARC.RecordFactory.ListLeader()
                 ' The leader is rebuilt for the worksheet before the record is serialized again.
-                Catalog.SetLeaderValue(ldr, False, WORKSHEET_ID)
+                MARC.MarcConverter.SetLeaderValue(ldr, False, WORKSHEET_ID)
 
-                marcLOC = mc.ConvertAsMARC(ldr, ctrlFields, varFields, MARC.MarcConverter.MARCFORMAT.ISO2709, WORKSHEET_ID)
+                marcLOC = mc.ConvertAsMARC(ldr, ctrlFields, varFields, MARC.MarcConverter.MARCFORMAT.LOC, WORKSHEET_ID)
                 VALs.Clear()
                 VALs.Add("MARC_LOC", marcLOC)
                 ' catalog_ruas rows are written only when the Catalogs update reports success.

@@ -212,7 +212,7 @@ namespace MARC
         /// no named member, such as (RecordStatus)12, has no field, so its number text "12" is
         /// used. That is two characters and widens the header.
         /// </summary>
-        private static string Code(Enum value)
+        internal static string Code(Enum value)
         {
             var field = value.GetType().GetField(value.ToString());
             if (field == null)

@@ -185,95 +185,95 @@ namespace MARC
         {
             if (IsNew)
             {
-                ListLeader.recordstatus = Leader.RecordStatus.n;
+                ListLeader.recordstatus = Leader.RecordStatus.New;
             }
             else
             {
-                ListLeader.recordstatus = Leader.RecordStatus.c;
+                ListLeader.recordstatus = Leader.RecordStatus.CorrectedOrRevised;
             }
             if (WorksheetID == 1)
             {
-                ListLeader.typeofrecord = Leader.TypeOfRecord.a;
+                ListLeader.typeofrecord = Leader.TypeOfRecord.LanguageMaterial;
             }
             else if (WorksheetID == 2)
             {
-                ListLeader.typeofrecord = Leader.TypeOfRecord.m;
+                ListLeader.typeofrecord = Leader.TypeOfRecord.ComputerFile;
             }
             else if (WorksheetID == 3)
             {
-                ListLeader.typeofrecord = Leader.TypeOfRecord.g;
+                ListLeader.typeofrecord = Leader.TypeOfRecord.ProjectedMedium;
             }
             else if (WorksheetID == 4)
             {
-                ListLeader.typeofrecord = Leader.TypeOfRecord.a;
+                ListLeader.typeofrecord = Leader.TypeOfRecord.LanguageMaterial;
             }
             else if (WorksheetID == 5)
             {
-                ListLeader.typeofrecord = Leader.TypeOfRecord.e;
+                ListLeader.typeofrecord = Leader.TypeOfRecord.CartographicMaterial;
             }
             else if (WorksheetID == 6)
             {
-                ListLeader.typeofrecord = Leader.TypeOfRecord.k;
+                ListLeader.typeofrecord = Leader.TypeOfRecord.TwoDimensionalGraphic;
             }
             else if (WorksheetID == 7)
             {
-                ListLeader.typeofrecord = Leader.TypeOfRecord.g;
+                ListLeader.typeofrecord = Leader.TypeOfRecord.ProjectedMedium;
             }
             else if (WorksheetID == 8)
             {
-                ListLeader.typeofrecord = Leader.TypeOfRecord.j;
+                ListLeader.typeofrecord = Leader.TypeOfRecord.MusicalSound;
             }
             else if (WorksheetID == 9)
             {
-                ListLeader.typeofrecord = Leader.TypeOfRecord.p;
+                ListLeader.typeofrecord = Leader.TypeOfRecord.MixedMaterials;
             }
             else if (WorksheetID == 10)
             {
-                ListLeader.typeofrecord = Leader.TypeOfRecord.j;
+                ListLeader.typeofrecord = Leader.TypeOfRecord.MusicalSound;
             }
             else if (WorksheetID == 11)
             {
-                ListLeader.typeofrecord = Leader.TypeOfRecord.g;
+                ListLeader.typeofrecord = Leader.TypeOfRecord.ProjectedMedium;
             }
             else if (WorksheetID == 12)
             {
-                ListLeader.typeofrecord = Leader.TypeOfRecord.t;
+                ListLeader.typeofrecord = Leader.TypeOfRecord.ManuscriptLanguageMaterial;
             }
             else if (WorksheetID == 13)
             {
-                ListLeader.typeofrecord = Leader.TypeOfRecord.a;
+                ListLeader.typeofrecord = Leader.TypeOfRecord.LanguageMaterial;
             }
             else if (WorksheetID == 41)
             {
-                ListLeader.typeofrecord = Leader.TypeOfRecord.a;
+                ListLeader.typeofrecord = Leader.TypeOfRecord.LanguageMaterial;
             }
             else if (WorksheetID == 21)
             {
-                ListLeader.typeofrecord = Leader.TypeOfRecord.k;
+                ListLeader.typeofrecord = Leader.TypeOfRecord.TwoDimensionalGraphic;
             }
             else if (WorksheetID == 20)
             {
-                ListLeader.typeofrecord = Leader.TypeOfRecord.m;
+                ListLeader.typeofrecord = Leader.TypeOfRecord.ComputerFile;
             }
             else if (WorksheetID == 102)
             {
-                ListLeader.typeofrecord = Leader.TypeOfRecord.a;
+                ListLeader.typeofrecord = Leader.TypeOfRecord.LanguageMaterial;
             }
             else
             {
-                ListLeader.typeofrecord = Leader.TypeOfRecord.a;
+                ListLeader.typeofrecord = Leader.TypeOfRecord.LanguageMaterial;
             }
             if (WorksheetID == 4 || WorksheetID == 13)
             {
-                ListLeader.bibliographiclevel = Leader.BibliographicLevel.s;
+                ListLeader.bibliographiclevel = Leader.BibliographicLevel.Serial;
             }
             else if (WorksheetID == 15 || WorksheetID == 102)
             {
-                ListLeader.bibliographiclevel = Leader.BibliographicLevel.a;
+                ListLeader.bibliographiclevel = Leader.BibliographicLevel.MonographicComponentPart;
             }
             else
             {
-                ListLeader.bibliographiclevel = Leader.BibliographicLevel.m;
+                ListLeader.bibliographiclevel = Leader.BibliographicLevel.Monograph;
             }
         }
         /// <summary>
@@ -300,11 +300,11 @@ namespace MARC
             }
             xpath = xpath.TrimStart('<');
             XmlNodeList xnl;//record xmlNode
-            // Only a collection root or a bare record root is read; a recordData root, as written
-            // by GetMARCXML21, matches "/record" and yields no records.
-            if (XML.Contains("<collection"))
+            // A collection or recordData root (the latter as written by GetMARCXML21) is read
+            // through its records; otherwise the document is a bare record.
+            if (XML.Contains("<collection") || XML.Contains("<recordData"))
             {
-                xnl = xd.SelectNodes("/collection/record");
+                xnl = xd.SelectNodes("/" + xpath + "/record");
             }
             else
             {

@@ -19,20 +19,20 @@ namespace MARC
         /// </summary>
         public class ListLeader
         {
-            public Leader.RecordStatus recordstatus = Leader.RecordStatus.n;
-            public Leader.TypeOfRecord typeofrecord = Leader.TypeOfRecord.a;
-            public Leader.BibliographicLevel bibliographiclevel = Leader.BibliographicLevel.m;
+            public Leader.RecordStatus recordstatus = Leader.RecordStatus.New;
+            public Leader.TypeOfRecord typeofrecord = Leader.TypeOfRecord.LanguageMaterial;
+            public Leader.BibliographicLevel bibliographiclevel = Leader.BibliographicLevel.Monograph;
             public Leader.TypeOfControl typeofcontrol = Leader.TypeOfControl.None;
-            public Leader.CharacterCodingScheme charactercodingscheme = Leader.CharacterCodingScheme.a;
-            public Leader.IndicatorCount indicatorcount = Leader.IndicatorCount._2;
-            public Leader.SubfieldCodeCount subfieldcodecount = Leader.SubfieldCodeCount._2;
+            public Leader.CharacterCodingScheme charactercodingscheme = Leader.CharacterCodingScheme.Unicode;
+            public Leader.IndicatorCount indicatorcount = Leader.IndicatorCount.TwoIndicators;
+            public Leader.SubfieldCodeCount subfieldcodecount = Leader.SubfieldCodeCount.TwoSubfieldCodes;
             public Leader.EncodingLevel encodinglevel = Leader.EncodingLevel.None;
-            public Leader.DescriptiveCatalogingForm descriptivecatalogingform = Leader.DescriptiveCatalogingForm.a;
+            public Leader.DescriptiveCatalogingForm descriptivecatalogingform = Leader.DescriptiveCatalogingForm.Aacr2;
             public Leader.MultipartResourceRecordLevel multipartresourcerecordlevel = Leader.MultipartResourceRecordLevel.None;
-            public Leader.LengthOfTheLengthOfFieldPortion lengthofthelengthoffieldportion = Leader.LengthOfTheLengthOfFieldPortion._4;
-            public Leader.LengthOfTheStartingCharacterPositionPortion lengthofthestartingcharacterpositionportion = Leader.LengthOfTheStartingCharacterPositionPortion._5;
-            public Leader.LengthOfTheImplementationDefinedPortion lengthoftheimplementationdefinedportion = Leader.LengthOfTheImplementationDefinedPortion._0;
-            public Leader.Undefined undefined = Leader.Undefined._0;
+            public Leader.LengthOfTheLengthOfFieldPortion lengthofthelengthoffieldportion = Leader.LengthOfTheLengthOfFieldPortion.FourLengthPortion;
+            public Leader.LengthOfTheStartingCharacterPositionPortion lengthofthestartingcharacterpositionportion = Leader.LengthOfTheStartingCharacterPositionPortion.FiveStartPortion;
+            public Leader.LengthOfTheImplementationDefinedPortion lengthoftheimplementationdefinedportion = Leader.LengthOfTheImplementationDefinedPortion.NoImplementationPortion;
+            public Leader.Undefined undefined = Leader.Undefined.Zero;
         }
 
         /// <summary>
@@ -94,76 +94,76 @@ namespace MARC
         {
             if (WorksheetID == 1)
             {
-                return Leader.TypeOfRecord.a;
+                return Leader.TypeOfRecord.LanguageMaterial;
             }
             else if (WorksheetID == 2)
             {
-                return Leader.TypeOfRecord.m;
+                return Leader.TypeOfRecord.ComputerFile;
             }
             else if (WorksheetID == 3)
             {
-                return Leader.TypeOfRecord.g;
+                return Leader.TypeOfRecord.ProjectedMedium;
             }
             else if (WorksheetID == 4)
             {
-                return Leader.TypeOfRecord.s;
+                return Leader.TypeOfRecord.ElectronicResource;
             }
             else if (WorksheetID == 5)
             {
-                return Leader.TypeOfRecord.e;
+                return Leader.TypeOfRecord.CartographicMaterial;
             }
             else if (WorksheetID == 6)
             {
-                return Leader.TypeOfRecord.k;
+                return Leader.TypeOfRecord.TwoDimensionalGraphic;
             }
             else if (WorksheetID == 7)
             {
-                return Leader.TypeOfRecord.g;
+                return Leader.TypeOfRecord.ProjectedMedium;
             }
             else if (WorksheetID == 8)
             {
-                return Leader.TypeOfRecord.j;
+                return Leader.TypeOfRecord.MusicalSound;
             }
             else if (WorksheetID == 9)
             {
-                return Leader.TypeOfRecord.p;
+                return Leader.TypeOfRecord.MixedMaterials;
             }
             else if (WorksheetID == 10)
             {
-                return Leader.TypeOfRecord.j;
+                return Leader.TypeOfRecord.MusicalSound;
             }
             else if (WorksheetID == 11)
             {
-                return Leader.TypeOfRecord.g;
+                return Leader.TypeOfRecord.ProjectedMedium;
             }
             else if (WorksheetID == 12)
             {
-                return Leader.TypeOfRecord.t;
+                return Leader.TypeOfRecord.ManuscriptLanguageMaterial;
             }
             else if (WorksheetID == 13)
             {
-                return Leader.TypeOfRecord.s;
+                return Leader.TypeOfRecord.ElectronicResource;
             }
 
             else if (WorksheetID == 41)
             {
-                return Leader.TypeOfRecord.a;
+                return Leader.TypeOfRecord.LanguageMaterial;
             }
             else if (WorksheetID == 21)
             {
-                return Leader.TypeOfRecord.k;
+                return Leader.TypeOfRecord.TwoDimensionalGraphic;
             }
             else if (WorksheetID == 20)
             {
-                return Leader.TypeOfRecord.m;
+                return Leader.TypeOfRecord.ComputerFile;
             }
             else if (WorksheetID == 102)
             {
-                return Leader.TypeOfRecord.a;
+                return Leader.TypeOfRecord.LanguageMaterial;
             }
             else
             {
-                return Leader.TypeOfRecord.a;
+                return Leader.TypeOfRecord.LanguageMaterial;
             }
         }
 
@@ -242,7 +242,7 @@ namespace MARC
             {
                 // The leader type comes from the worksheet, not from ListLeader.typeofrecord, and
                 // decides which layout the 006 and 008 repairs below apply.
-                string TypeOfRecord = GetTypeOfRecord(WorksheetID).ToString();
+                string TypeOfRecord = Leader.Code(GetTypeOfRecord(WorksheetID));
                 
                 // Every fixed field is padded to its full length before the repair pass. The
                 // repair code reads positions with Substring, and a shorter value would throw

@@ -1,0 +1,9 @@
+Public Class ItemEditor
+
+    Public Enum ActionType
+        Add
+        Edit
+        Delete
+    End Enum
+
+End Class
