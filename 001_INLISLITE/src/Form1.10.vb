@@ -354,6 +354,7 @@ Partial Public Class Form1
                 End If
                 UpdateTerminal = dt.Rows.Item(i).Item("UpdateTerminal").ToString
 
+                CConnection.SetConnectionMySQL2(False)
                 AssignQuery.Clear()
                 AssignQuery.Add("ID", ID)
                 Dim result As String = CCommand.ExecScalarWithParameter(AssignQuery, "SELECT ID FROM worksheets WHERE ID = " & CConnection.ParameterSymbol & "ID", "")

@@ -380,7 +380,7 @@ Partial Public Class Form1
                 Dim CountSMP As String = dt.Rows(i)("CountSMP").ToString
                 Dim CountSMA As String = dt.Rows(i)("CountSMA").ToString
                 Dim CountD1 As String = dt.Rows(i)("CountD1").ToString
-                Dim CountD2 As String = dt.Rows(i)("CountD1").ToString
+                Dim CountD2 As String = dt.Rows(i)("CountD2").ToString
                 Dim CountD3 As String = dt.Rows(i)("CountD3").ToString
                 Dim CountS1 As String = dt.Rows(i)("CountS1").ToString
                 Dim CountS2 As String = dt.Rows(i)("CountS2").ToString
@@ -388,8 +388,8 @@ Partial Public Class Form1
 
                 Dim CountLaki As String = dt.Rows(i)("CountLaki").ToString
                 Dim CountPerempuan As String = dt.Rows(i)("CountPerempuan").ToString
-                Dim TujuanKunjungan As String = dt.Rows(i)("TujuanKunjunganName").ToString
-                Dim Location As String = dt.Rows(i)("LocationName").ToString
+                Dim TujuanKunjungan As String = dt.Rows(i)("TujuanKunjunganName").ToString.ToLower
+                Dim Location As String = dt.Rows(i)("LocationName").ToString.ToLower
                 Dim CreateBy As String = dt.Rows(i)("CreateBy").ToString.ToLower
                 Dim CreateDate As String = dt.Rows(i)("CreateDate").ToString
                 If Not String.IsNullOrEmpty(CreateDate) Then CreateDate = String.Format("{0:yyyy-MM-dd}", CDate(CreateDate))

@@ -402,7 +402,7 @@ Partial Public Class Form1
                 If cbAppend.Checked = True Then
                     param2.Clear()
                     param2.Add("Member_id", memberId)
-                    CCommand.ExecNonQuery("DELETE FROM memberloanauthorizelocation WHERE Member_id = " & CConnection.ParameterSymbol & "Member_id", param2)
+                    CCommand.ExecNonQuery("DELETE FROM memberloanauthorizecategory WHERE Member_id = " & CConnection.ParameterSymbol & "Member_id", param2)
                 End If
 
                 param1.Clear()

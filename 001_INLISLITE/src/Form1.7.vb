@@ -40,7 +40,7 @@ Partial Public Class Form1
       Try
         Dim strCode As String = DT.Rows(RowIndex).Item("Code").ToString
         Dim strName As String = DT.Rows(RowIndex).Item("Name").ToString
-        Dim strWorksheet As String = DT.Rows(RowIndex).Item("WorksheetName").ToString
+        Dim strWorksheet As String = DT.Rows(RowIndex).Item("WorksheetName").ToString.ToLower
         If strWorksheet = "berkas komputer" Then strWorksheet = "sumber elektronik"
         Dim strCreateBy As String = DT.Rows(RowIndex).Item("CreateBy").ToString.ToLower
         Dim strCreateDate As String = DT.Rows(RowIndex).Item("CreateDate").ToString

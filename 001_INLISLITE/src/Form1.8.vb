@@ -369,7 +369,7 @@ Partial Public Class Form1
                             Dim Judul245c As String = ""
                             If Not String.IsNullOrWhiteSpace(Judul) Then
                                 Judul245 = Judul
-                                If Judul245.Contains(":") OrElse Judul245.Contains(";") OrElse Not Judul245.Contains("/") Then
+                                If Judul245.Contains(":") OrElse Judul245.Contains(";") OrElse Judul245.Contains("/") Then
                                     ' The lazy match stops at the first ":", ";" or "/" and keeps
                                     ' that mark. For "Laskar pelangi : sebuah novel / Andrea
                                     ' Hirata" this gives "Laskar pelangi :", so the field keeps
@@ -437,9 +437,9 @@ Partial Public Class Form1
                         End If
 
                         ' Field 260
-                        Dim marcPP_260a_tempat As String = ""
-                        Dim marcPP_260b_penerbit As String = ""
-                        Dim marcPP_260c_tahun_terbit As String = ""
+                        Dim marcPP_260a_tempat As String = strKota
+                        Dim marcPP_260b_penerbit As String = strPnrbt
+                        Dim marcPP_260c_tahun_terbit As String = strThnTerbit
                         If Not String.IsNullOrWhiteSpace(marcPP_260a_tempat) Then
                             marcPP_260a_tempat = "$a " & marcPP_260a_tempat
                         End If
@@ -605,7 +605,7 @@ Partial Public Class Form1
                         If Not String.IsNullOrEmpty(UpdateDate) Then
                             AHTCat.Add("UpdateDate", UpdateDate)
                         End If
-                        If Not String.IsNullOrEmpty(UpdateDate) Then
+                        If Not String.IsNullOrEmpty(UpdateTerminal) Then
                             AHTCat.Add("UpdateTerminal", UpdateTerminal)
                         End If
 
