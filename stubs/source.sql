@@ -1,6 +1,6 @@
 -- Stand-in for the OLD library database (connection 1) that the program reads. It is another
 -- product's data: only the tables and columns this code reads, writes or alters, spelled and
--- typed as the code treats them. Dates the code copies as text, without CDate, are text here.
+-- typed as the code treats them.
 -- No rows. Loaded by stubs/setup.sh into inlislite_old.
 
 CREATE TABLE branchs (ID INT AUTO_INCREMENT PRIMARY KEY, Code VARCHAR(50), Name VARCHAR(255), IsDelete TINYINT(1),
@@ -63,9 +63,9 @@ CREATE TABLE collections (ID INT AUTO_INCREMENT PRIMARY KEY, NomorBarcode VARCHA
   CreateBy VARCHAR(50), CreateDate DATETIME, CreateTerminal VARCHAR(100), UpdateBy VARCHAR(50), UpdateDate DATETIME, UpdateTerminal VARCHAR(100));
 CREATE TABLE collectionloans (ID BIGINT PRIMARY KEY, CollectionCount INT, LateCount INT, ExtendCount INT, LoanCount INT, ReturnCount INT,
   Member_id INT, Branch_id INT,
-  CreateBy VARCHAR(50), CreateDate VARCHAR(19), CreateTerminal VARCHAR(100), UpdateBy VARCHAR(50), UpdateDate VARCHAR(19), UpdateTerminal VARCHAR(100));
-CREATE TABLE collectionloanitems (ID INT AUTO_INCREMENT PRIMARY KEY, CollectionLoan_id BIGINT, LoanDate VARCHAR(19), DueDate VARCHAR(19),
-  ActualReturn VARCHAR(19), LateDays INT, LoanStatus VARCHAR(50), Collection_id INT, member_id INT);
+  CreateBy VARCHAR(50), CreateDate DATETIME, CreateTerminal VARCHAR(100), UpdateBy VARCHAR(50), UpdateDate DATETIME, UpdateTerminal VARCHAR(100));
+CREATE TABLE collectionloanitems (ID INT AUTO_INCREMENT PRIMARY KEY, CollectionLoan_id BIGINT, LoanDate DATETIME, DueDate DATETIME,
+  ActualReturn DATETIME, LateDays INT, LoanStatus VARCHAR(50), Collection_id INT, member_id INT);
 
 CREATE TABLE membersonline (ID INT AUTO_INCREMENT PRIMARY KEY, NoAnggota VARCHAR(50), NickName VARCHAR(100), Email VARCHAR(255), Password VARCHAR(255),
   Activation_Code VARCHAR(255), Status VARCHAR(50), LocationLoanid INT,
@@ -74,12 +74,12 @@ CREATE TABLE tujuan_kunjungan (ID INT AUTO_INCREMENT PRIMARY KEY, Code VARCHAR(5
   CreateBy VARCHAR(50), CreateDate DATETIME, CreateTerminal VARCHAR(100), UpdateBy VARCHAR(50), UpdateDate DATETIME, UpdateTerminal VARCHAR(100));
 CREATE TABLE memberguesses (ID INT AUTO_INCREMENT PRIMARY KEY, NoAnggota VARCHAR(50), Nama VARCHAR(255), Profesi VARCHAR(100), PendidikanTerakhir VARCHAR(100),
   JenisKelamin VARCHAR(50), Alamat VARCHAR(255), Deskripsi VARCHAR(255), LocationLoans_id INT,
-  CreateBy VARCHAR(50), CreateDate VARCHAR(19), CreateTerminal VARCHAR(100), UpdateBy VARCHAR(50), UpdateDate VARCHAR(19), UpdateTerminal VARCHAR(100));
+  CreateBy VARCHAR(50), CreateDate DATETIME, CreateTerminal VARCHAR(100), UpdateBy VARCHAR(50), UpdateDate DATETIME, UpdateTerminal VARCHAR(100));
 CREATE TABLE groupguesses (ID INT AUTO_INCREMENT PRIMARY KEY, NamaKetua VARCHAR(255), NomerTelponKetua VARCHAR(50), AsalInstansi VARCHAR(255),
   AlamatInstansi VARCHAR(255), CountPersonel INT, CountPNS INT, CountPSwasta INT, CountPeneliti INT, CountGuru INT, CountDosen INT, CountPensiunan INT,
   CountTNI INT, CountWiraswasta INT, CountPelajar INT, CountMahasiswa INT, CountLainnya INT, CountSD INT, CountSMP INT, CountSMA INT, CountD1 INT,
   CountD2 INT, CountD3 INT, CountS1 INT, CountS2 INT, CountS3 INT, CountLaki INT, CountPerempuan INT, TujuanKunjungan_ID INT, Location_ID INT,
-  CreateBy VARCHAR(50), CreateDate VARCHAR(19), CreateTerminal VARCHAR(100), UpdateBy VARCHAR(50), UpdateDate VARCHAR(19), UpdateTerminal VARCHAR(100));
+  CreateBy VARCHAR(50), CreateDate DATETIME, CreateTerminal VARCHAR(100), UpdateBy VARCHAR(50), UpdateDate DATETIME, UpdateTerminal VARCHAR(100));
 CREATE TABLE JenisPelanggaran (ID INT AUTO_INCREMENT PRIMARY KEY, JenisPelanggaran VARCHAR(255), Keterangan VARCHAR(255),
   CreateBy VARCHAR(50), CreateDate DATETIME, CreateTerminal VARCHAR(100), UpdateBy VARCHAR(50), UpdateDate DATETIME, UpdateTerminal VARCHAR(100));
 CREATE TABLE JenisDenda (ID INT AUTO_INCREMENT PRIMARY KEY, Code VARCHAR(50), Name VARCHAR(255),
