@@ -31,8 +31,7 @@ Public Class DataLayerTests
         CApplication.CurrentErrorMessage = Nothing
         Assert.False(CCommand.TestConnection())
         Assert.Contains("Access denied", CApplication.CurrentErrorMessage)
-        Dim LogFile = IO.Path.Combine(CApplication.LogPath, Format(Now.Date, "yyyyMMdd") & "." & CApplication.LogExt)
-        Assert.Contains("Access denied", IO.File.ReadAllText(LogFile))
+        Assert.Contains("Access denied", TestDb.TodaysLog())
     End Sub
 
     <Fact>

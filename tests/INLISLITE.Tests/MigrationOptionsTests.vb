@@ -12,8 +12,7 @@ Public Class MigrationOptionsTests
         TestDb.Run(Form, "MigrateHolidays")
 
         Assert.Contains("holidays result. Inserted : 1. Skipped : 0. Error : 1", TestDb.LogText(Form))
-        Dim LogFile = IO.Path.Combine(CApplication.LogPath, Format(Now.Date, "yyyyMMdd") & "." & CApplication.LogExt)
-        Assert.Contains("Duplicate entry '1'", IO.File.ReadAllText(LogFile))
+        Assert.Contains("Duplicate entry '1'", TestDb.TodaysLog())
     End Sub
 
     <Fact>

@@ -85,6 +85,11 @@ Public Module TestDb
         Next
     End Sub
 
+    ''' <summary>The text of the day's log file.</summary>
+    Public Function TodaysLog() As String
+        Return IO.File.ReadAllText(IO.Path.Combine(CApplication.LogPath, Format(Now.Date, "yyyyMMdd") & "." & CApplication.LogExt))
+    End Function
+
     Public Function LogText(Form As Form1) As String
         Return Form.Controls.Find("rtbInfo", True)(0).Text
     End Function
