@@ -62,4 +62,14 @@ Public Class DataLayerTests
         Assert.Equal(0, CCommand.ExecDataAdapter("SELECT nothing FROM nowhere").Rows.Count)
     End Sub
 
+    <Fact>
+    Public Sub NewCatalogIdentifiersFollowTheLargestOfTheirForm()
+        TestDb.Reset()
+        CConnection.SetConnectionMySQL2(False)
+        Assert.Equal("INLIS000000000000001", Catalog.GetNewControlNumber())
+        TestDb.Exec(TestDb.NewDb, "INSERT INTO catalogs (ControlNumber, BIBID) VALUES ('INLIS000000000000009', '00000000041'), ('INLIS-X', '0010-0415000099'), ('inlis000000000000002', '00000000007')")
+        Assert.Equal("INLIS000000000000010", Catalog.GetNewControlNumber())
+        Assert.Equal("00000000042", Catalog.GetNewBIBID())
+    End Sub
+
 End Class
