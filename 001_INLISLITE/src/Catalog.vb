@@ -4,29 +4,30 @@
 ''' </summary>
 Public Class Catalog
 
-    Private Const ControlNumberPrefix As String = "INLIS"
-    Private Const ControlNumberDigits As Integer = 15
-    Private Const BIBIDDigits As Integer = 11
-
     ''' <summary>
-    ''' The prefix and the zero-padded number after the largest control number of that form.
+    ''' The prefix "INLIS" and the zero-padded number after the largest control number of that form.
     ''' </summary>
     Public Shared Function GetNewControlNumber() As String
-        Dim Parameters As New CTwoArraylist
-        Parameters.Add("Pattern", "^" & ControlNumberPrefix & "[0-9]{" & ControlNumberDigits & "}$")
-        Dim Last As String = CCommand.ExecScalarWithParameter(Parameters, "SELECT MAX(ControlNumber) FROM catalogs WHERE ControlNumber REGEXP " & CConnection.ParameterSymbol & "Pattern", "")
-        If Last.Length > 0 Then Last = Last.Substring(ControlNumberPrefix.Length)
-        Return ControlNumberPrefix & (Val(Last) + 1).ToString(New String("0"c, ControlNumberDigits))
+        Return GetNextNumber("ControlNumber", "INLIS", 15)
     End Function
 
     ''' <summary>
     ''' The zero-padded number after the largest BIBID of that form.
     ''' </summary>
     Public Shared Function GetNewBIBID() As String
+        Return GetNextNumber("BIBID", "", 11)
+    End Function
+
+    ''' <summary>
+    ''' Prefix and Digits zero-padded digits: one more than the largest value of the column that has
+    ''' exactly that form, or 1 when there is none.
+    ''' </summary>
+    Private Shared Function GetNextNumber(ByVal ColumnName As String, ByVal Prefix As String, ByVal Digits As Integer) As String
         Dim Parameters As New CTwoArraylist
-        Parameters.Add("Pattern", "^[0-9]{" & BIBIDDigits & "}$")
-        Dim Last As String = CCommand.ExecScalarWithParameter(Parameters, "SELECT MAX(BIBID) FROM catalogs WHERE BIBID REGEXP " & CConnection.ParameterSymbol & "Pattern", "")
-        Return (Val(Last) + 1).ToString(New String("0"c, BIBIDDigits))
+        Parameters.Add("Pattern", "^" & Prefix & "[0-9]{" & Digits & "}$")
+        Dim Last As String = CCommand.ExecScalarWithParameter(Parameters, "SELECT MAX(" & ColumnName & ") FROM catalogs WHERE " & ColumnName & " REGEXP " & CConnection.ParameterSymbol & "Pattern", "")
+        If Last.Length > 0 Then Last = Last.Substring(Prefix.Length)
+        Return Prefix & (Val(Last) + 1).ToString(New String("0"c, Digits))
     End Function
 
 End Class

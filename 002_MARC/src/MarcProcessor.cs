@@ -33,7 +33,7 @@ namespace MARC
         public MarcDirectorySubItem CreateSubItem(string delimiter)
         {
             var subItem = new MarcDirectorySubItem();
-            foreach (string piece in (Value ?? "").Split(new[] { delimiter }, StringSplitOptions.RemoveEmptyEntries))
+            foreach (string piece in Value.Split(new[] { delimiter }, StringSplitOptions.RemoveEmptyEntries))
             {
                 string code = piece.Substring(0, 1);
                 if (!subItem.SubRuas.ContainsKey(code))
