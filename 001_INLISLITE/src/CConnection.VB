@@ -80,7 +80,7 @@ Public Class CConnection
             Dim ApplicationConfig As New Hashtable
             ApplicationConfig = CConfig.GetApplicationConfigHT(CApplication.ApplicationConnectionPathMySQL1)
 
-            SetConnectionString(EServerType.MySQL1, ApplicationConfig("ServerName").ToString, ApplicationConfig("DatabaseName").ToString, ApplicationConfig("UserName").ToString, ApplicationConfig("Password").ToString, ApplicationConfig("Port").ToString)
+            SetConnectionString(EServerType.MySQL1, ApplicationConfig("ServerName"), ApplicationConfig("DatabaseName"), ApplicationConfig("UserName"), ApplicationConfig("Password"), ApplicationConfig("Port"))
         End If
     End Sub
 
@@ -93,7 +93,7 @@ Public Class CConnection
             Dim ApplicationConfig As New Hashtable
             ApplicationConfig = CConfig.GetApplicationConfigHT(CApplication.ApplicationConnectionPathMySQL2)
 
-            SetConnectionString(EServerType.MySQL2, ApplicationConfig("ServerName").ToString, ApplicationConfig("DatabaseName").ToString, ApplicationConfig("UserName").ToString, ApplicationConfig("Password").ToString, ApplicationConfig("Port").ToString)
+            SetConnectionString(EServerType.MySQL2, ApplicationConfig("ServerName"), ApplicationConfig("DatabaseName"), ApplicationConfig("UserName"), ApplicationConfig("Password"), ApplicationConfig("Port"))
         End If
     End Sub
 

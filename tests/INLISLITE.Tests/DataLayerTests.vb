@@ -35,6 +35,15 @@ Public Class DataLayerTests
     End Sub
 
     <Fact>
+    Public Sub MissingSettingsFileFailsTheTestInsteadOfThrowing()
+        TestDb.Reset()
+        IO.File.Delete(CApplication.ApplicationConnectionPathMySQL1)
+        CConnection.SetConnectionMySQL1(True)
+        Assert.False(CCommand.TestConnection())
+        Assert.Contains("ConnectionMySQL1.cfg", TestDb.TodaysLog())
+    End Sub
+
+    <Fact>
     Public Sub InsertAndUpdateQuoteReservedColumnNames()
         TestDb.Reset()
         CConnection.SetConnectionMySQL2(False)
