@@ -66,13 +66,13 @@ namespace MARC
             }
 
 
-            // Picks the $a part of the field value. "$a123 X" splits to ["123 X"] and takes
-            // element 0; "10 $a123" splits to ["10 ", "123"] and takes element 1, skipping the
-            // indicator text before the first $a.
+            // Picks the $a part of the field value, up to the next subfield. "$a123 X$b2" splits
+            // to ["123 X$b2"] and takes "123 X" from element 0; "10 $a123" splits to ["10 ",
+            // "123"] and takes element 1, skipping the indicator text before the first $a.
             callNumber = callNumber.SafeTrim();
             string[] tmpSplit = callNumber.Split(new string[] { "$a" }, StringSplitOptions.RemoveEmptyEntries);
-            if (callNumber.StartsWith("$a") && tmpSplit.Any()) callNumber = tmpSplit[0];
-            else if (tmpSplit.Count() > 1) callNumber = tmpSplit[1];
+            if (callNumber.StartsWith("$a") && tmpSplit.Any()) callNumber = tmpSplit[0].Split('$')[0];
+            else if (tmpSplit.Count() > 1) callNumber = tmpSplit[1].Split('$')[0];
 
             // Strips leftover '$' characters at either end, so a trailing "$" separator does not
             // end up in the call number.

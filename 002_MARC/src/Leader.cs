@@ -223,6 +223,19 @@ namespace MARC
             return attributes.Length > 0 ? attributes[0].Description : value.ToString();
         }
 
+        /// <summary>
+        /// The member that writes the given header character, None for a blank; fallback when no
+        /// member writes it.
+        /// </summary>
+        internal static T FromCode<T>(string code, T fallback) where T : struct
+        {
+            foreach (T value in Enum.GetValues(typeof(T)))
+            {
+                if (Code((Enum)(object)value).Replace("None", " ") == code) return value;
+            }
+            return fallback;
+        }
+
         public enum BibliographicLevel
         {
             [Description("a")] MonographicComponentPart,

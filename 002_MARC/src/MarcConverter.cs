@@ -359,10 +359,22 @@ namespace MARC
                         DataFields = listData
                     });
                 }
-                // The leader of the XML is not used; each record gets a fresh leader marked new,
-                // with worksheet 1, so type a and level m.
+                // The record status, type, level, coding and cataloguing positions come from the
+                // leader of the XML; a leader too short to hold them, or a character no member
+                // writes, keeps worksheet 1's values: new, type a and level m.
                 RecordFactory.ListLeader rl = new RecordFactory.ListLeader();
                 SetLeaderValue(rl, true, 1);
+                if (nitem.Length >= 20)
+                {
+                    rl.recordstatus = Leader.FromCode(nitem.Substring(5, 1), rl.recordstatus);
+                    rl.typeofrecord = Leader.FromCode(nitem.Substring(6, 1), rl.typeofrecord);
+                    rl.bibliographiclevel = Leader.FromCode(nitem.Substring(7, 1), rl.bibliographiclevel);
+                    rl.typeofcontrol = Leader.FromCode(nitem.Substring(8, 1), rl.typeofcontrol);
+                    rl.charactercodingscheme = Leader.FromCode(nitem.Substring(9, 1), rl.charactercodingscheme);
+                    rl.encodinglevel = Leader.FromCode(nitem.Substring(17, 1), rl.encodinglevel);
+                    rl.descriptivecatalogingform = Leader.FromCode(nitem.Substring(18, 1), rl.descriptivecatalogingform);
+                    rl.multipartresourcerecordlevel = Leader.FromCode(nitem.Substring(19, 1), rl.multipartresourcerecordlevel);
+                }
                 Record record = TheRecordFactory.BuildRecord(rl, (IList<ControlField>)listControlField, (IList<VariableField>)listVariableField, MARCFORMAT.LOC, 1);
                 String tetx = record.MARCCode;
 
@@ -389,11 +401,10 @@ namespace MARC
             // an ASP.NET request.
             string xslPath = System.Web.HttpContext.Current.Server.MapPath(XSLPath);
             TheXSLT.Load(xslPath);
-            // Encoding names are blanked so LoadXml on an in-memory string does not fail on a
-            // declared encoding that differs from the string.
-            TransactionXML = TransactionXML.Replace("utf-32", "");
-            TransactionXML = TransactionXML.Replace("utf-16", "");
-            TransactionXML = TransactionXML.Replace("utf-8", "");
+            // The encoding name in the XML declaration is blanked so LoadXml on an in-memory
+            // string does not fail on a declared encoding that differs from the string; the
+            // record text after the declaration is left as it is.
+            TransactionXML = Regex.Replace(TransactionXML, "^(\\s*<\\?xml[^>]*?encoding=[\"'])utf-(32|16|8)", "$1");
             x.LoadXml(TransactionXML);
             XmlReader reader = new System.Xml.XmlTextReader(new System.IO.StringReader(x.DocumentElement.OuterXml));
             TheXSLT.Transform(reader, null, writer);

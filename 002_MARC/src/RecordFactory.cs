@@ -1765,6 +1765,7 @@ namespace MARC
                             #endregion
                             break;
                     }
+                }
 
                     // Repair the variable field indicators
                     foreach (var varFld in variableFields)
@@ -2005,7 +2006,6 @@ namespace MARC
                                 break;
                         }
                     }
-                }
                 //Repair the 006 fields
                 ControlField code008 = controlFields.Where(x => x.Tag == "008").FirstOrDefault();
                 // The 006 copy needs an 008. Without one, 006 stays as repaired.
@@ -2248,8 +2248,8 @@ namespace MARC
 
             for (int i = 0; i < directory.Items.Count; i++)
             {
-                // Only tags above 10 are read as variable fields here.
-                if (Convert.ToInt32(directory.Items[i].Tag) <= 10) continue;
+                // Tags from 10 up are read as variable fields here.
+                if (Convert.ToInt32(directory.Items[i].Tag) < 10) continue;
 
                 string fieldText;
 
@@ -2322,13 +2322,13 @@ namespace MARC
 
         /// <summary>
         /// Splits a "$"-delimited value into subfields. The first character of each piece is the
-        /// code. Pieces of two characters or fewer are dropped.
+        /// code. Pieces without a value after the code, once trimmed, are dropped.
         /// </summary>
         private static IList<DataField> BuildDataFieldLOC(string text, string SubFieldDelimiter)
         {
             string temp = text.Replace("$", char.ConvertFromUtf32(31));
 
-            var dataFields = temp.Split(char.Parse(SubFieldDelimiter)).Where(str2 => str2.Length > 2).Select(str2 => new DataField
+            var dataFields = temp.Split(char.Parse(SubFieldDelimiter)).Where(str2 => str2.Trim().Length > 1).Select(str2 => new DataField
             {
                 Tag = str2.Substring(0, 1),
                 Value = str2.Substring(1).Replace(char.ConvertFromUtf32(30),"").Replace(char.ConvertFromUtf32(31), "").Trim()
@@ -2374,7 +2374,7 @@ namespace MARC
 
             for (int i = 0; i < directory.Items.Count; i++)
             {
-                if (Convert.ToInt32(directory.Items[i].Tag) <= 10) continue;
+                if (Convert.ToInt32(directory.Items[i].Tag) < 10) continue;
 
                 var fieldText = processText[i + 1];
 

@@ -25,7 +25,7 @@ public class MarcTests
         MarcConverter.SetLeaderValue(leader, true, 1);
         string marc = converter.ConvertAsMARC(leader,
             new List<ControlField> { Control("001", "INLIS000000000000001") },
-            new List<VariableField> { Variable("084", "$a 297 HAM"), Variable("090", "$a 999 X"), Variable("245", "$aLaskar pelangi$cAndrea"), Variable("990", "$aB001") },
+            new List<VariableField> { Variable("010", "$z9$a 2005012345"), Variable("084", "$a 297 HAM$b2"), Variable("090", "$a 999 X"), Variable("245", "$aLaskar pelangi$cAndrea"), Variable("990", "$aB001") },
             MarcConverter.MARCFORMAT.VELNEDOR, 1);
         return converter.ConvertAsRecord(marc, "^", "$", MarcConverter.MARCFORMAT.VELNEDOR);
     }
@@ -34,9 +34,9 @@ public class MarcTests
     public void VelnedorTextIsWrittenAndReadBack()
     {
         var record = Sample();
-        Assert.Equal(new[] { "084", "090", "245", "990" }, record.VariableField.Select(f => f.Tag));
-        Assert.Equal("$aLaskar pelangi$cAndrea", record.VariableField[2].Value);
-        Assert.Equal(new[] { "a", "c" }, record.VariableField[2].DataFields.Select(d => d.Tag));
+        Assert.Equal(new[] { "010", "084", "090", "245", "990" }, record.VariableField.Select(f => f.Tag));
+        Assert.Equal("$aLaskar pelangi$cAndrea", record.VariableField[3].Value);
+        Assert.Equal(new[] { "a", "c" }, record.VariableField[3].DataFields.Select(d => d.Tag));
         Assert.Equal("INLIS000000000000001", record.ControlField[0].Value);
     }
 
@@ -55,6 +55,7 @@ public class MarcTests
 
         var back = converter.ConvertAsRecord(marc, "\u001e", "\u001f", MarcConverter.MARCFORMAT.LOC);
         Assert.Equal("$aLaskar pelangi$cAndrea", back.VariableField.Single(f => f.Tag == "245").Value);
+        Assert.Equal(new[] { "z 9", "a 2005012345" }, back.VariableField.Single(f => f.Tag == "010").DataFields.Select(d => d.Tag + " " + d.Value));
     }
 
     [Fact]
@@ -95,6 +96,10 @@ public class MarcTests
         string mrc = converter.ConvertAsMARC(leader, Sample(), MarcConverter.MARCFORMAT.LOC, 1);
         var fromMrc = converter.XMLToRecords(mrc, MarcConverter.FILEFORMAT.MARC21MRC);
         Assert.Equal("B001", fromMrc.Single().GetNomorInduk());
+
+        var music = converter.MARC21XMLToRecords("<collection><record><leader>00000cjm a2200000 i 4500</leader>" +
+            "<datafield tag=\"245\" ind1=\"0\" ind2=\"0\"><subfield code=\"a\">Lagu</subfield></datafield></record></collection>");
+        Assert.Equal("cjm a22[BAD] i 4500", music.Single().Leader.Value.Substring(5));
     }
 
     [Fact]
