@@ -46,13 +46,16 @@ Public Class CCommand
         End Try
     End Function
 
-    Public Shared Function ExecDataAdapter(ByVal SQL As String, Optional ByRef IsError As Boolean = False, Optional ByVal IsStoredProcedure As Boolean = False, Optional ByVal Parameters As CTwoArraylist = Nothing) As DataTable
+    ''' <summary>
+    ''' Callers that give Parameters pass True for IsParameterized; the parameters are bound
+    ''' whenever they are given.
+    ''' </summary>
+    Public Shared Function ExecDataAdapter(ByVal SQL As String, Optional ByRef IsError As Boolean = False, Optional ByVal IsParameterized As Boolean = False, Optional ByVal Parameters As CTwoArraylist = Nothing) As DataTable
         Dim Result As New DataTable
         IsError = False
         Try
             Using Connection As DbConnection = CreateConnection()
                 Dim Command As DbCommand = CreateCommand(Connection, SQL, Parameters)
-                If IsStoredProcedure Then Command.CommandType = CommandType.StoredProcedure
                 Dim Adapter As DbDataAdapter
                 If TypeOf Command Is SqlCommand Then
                     Adapter = New SqlDataAdapter(CType(Command, SqlCommand))

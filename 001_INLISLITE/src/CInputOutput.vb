@@ -90,12 +90,12 @@ Public Class CInputOutput
     Public Shared Function FileToByte(ByVal Filename As String) As Byte()
         Dim Result As Byte() = Nothing
         Try
-            Dim fs As FileStream = New FileStream(Filename, FileMode.Open, FileAccess.Read)
-            ' Files of 2 GB or more overflow CInt, which lands in the Catch and returns Nothing.
-            Result = New Byte(CInt(fs.Length()) - 1) {}
-            fs.Read(Result, 0, fs.Length)
-            fs.Close()
-            fs.Dispose()
+            ' Files of 2 GB or more overflow CInt, which lands in the Catch and returns Nothing;
+            ' Using closes the file on that path too.
+            Using fs As FileStream = New FileStream(Filename, FileMode.Open, FileAccess.Read)
+                Result = New Byte(CInt(fs.Length()) - 1) {}
+                fs.Read(Result, 0, fs.Length)
+            End Using
         Catch ex As Exception
             Result = Nothing
             MsgBox(ex.Message, MsgBoxStyle.Critical)

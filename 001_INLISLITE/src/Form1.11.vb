@@ -197,7 +197,11 @@ Partial Public Class Form1
 
                 arraL.Add("CallNumber", CallNumber)
 
-                If CCommand.ExecInsertOrUpdate("collections", arraL, CCommand.InsertOrUpdate.Update, " WHERE NomorBarcode='" & NomorBarcode.Replace("\", "\\").Replace("'", "''") & "'") Then
+                ' A copy without its main record, or with a NULL part, joins to an empty call
+                ' number; it is skipped so that the call number already there is kept.
+                If String.IsNullOrEmpty(CallNumber) Then
+                    intSkip = intSkip + 1
+                ElseIf CCommand.ExecInsertOrUpdate("collections", arraL, CCommand.InsertOrUpdate.Update, " WHERE NomorBarcode='" & NomorBarcode.Replace("\", "\\").Replace("'", "''") & "'") Then
                     intInserted = intInserted + 1
                 Else
                     intError = intError + 1
@@ -370,21 +374,27 @@ Partial Public Class Form1
     End Sub
 
     Private Sub LinkLabel5_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles LinkLabel5.LinkClicked
+        Dim Previous As CConnection.EServerType = CConnection.ServerType
         CConnection.SetConnectionMySQL1()
         Dim JumlahData As Integer = CCommand.ExecScalar("SELECT COUNT(*) FROM historydata", "0")
+        If Previous = CConnection.EServerType.MySQL2 Then CConnection.SetConnectionMySQL2(False)
         MsgBox("Jumlah Data History : " & JumlahData.ToString("N0"), MsgBoxStyle.Information)
     End Sub
 
     Private Sub LinkLabel6_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles LinkLabel6.LinkClicked
+        Dim Previous As CConnection.EServerType = CConnection.ServerType
         CConnection.SetConnectionMySQL1()
         Dim JumlahData As Integer = CCommand.ExecScalar("SELECT COUNT(*) FROM membersonline", "0")
+        If Previous = CConnection.EServerType.MySQL2 Then CConnection.SetConnectionMySQL2(False)
         MsgBox("Jumlah Data Keanggotaan Online : " & JumlahData.ToString("N0"), MsgBoxStyle.Information)
     End Sub
 
     Private Sub LinkLabel7_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles LinkLabel7.LinkClicked
+        Dim Previous As CConnection.EServerType = CConnection.ServerType
         CConnection.SetConnectionMySQL1()
         Dim JumlahDataA As Integer = CCommand.ExecScalar("SELECT COUNT(*) FROM memberguesses", "0")
         Dim JumlahDataB As Integer = CCommand.ExecScalar("SELECT COUNT(*) FROM groupguesses", "0")
+        If Previous = CConnection.EServerType.MySQL2 Then CConnection.SetConnectionMySQL2(False)
         MsgBox("Jumlah Data Tamu (Per-orangan) : " & JumlahDataA.ToString("N0") & vbCrLf & "Jumlah Data Tamu (Rombonngan) : " & JumlahDataB.ToString("N0"), MsgBoxStyle.Information)
     End Sub
 

@@ -79,7 +79,7 @@ Partial Public Class Form1
 
                     Dim CreateBy As String = ""
                     Dim CreateDate As String = dt.Rows(i)("VISITE_DATE").ToString
-                    If Not String.IsNullOrEmpty(CreateDate) Then CreateDate = String.Format("{0:yyyy-MM-dd hh:mm:ss}", CDate(CreateDate))
+                    If Not String.IsNullOrEmpty(CreateDate) Then CreateDate = String.Format("{0:yyyy-MM-dd HH:mm:ss}", CDate(CreateDate))
                     Dim CreateTerminal As String = "MIGRATION"
                     Dim UpdateBy As String = ""
                     Dim UpdateDate As String = ""
@@ -511,10 +511,12 @@ Partial Public Class Form1
 
     Private Sub LinkLabel8_LinkClicked(sender As System.Object, e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles LinkLabel8.LinkClicked
 
+        Dim Previous As CConnection.EServerType = CConnection.ServerType
         CConnection.SetConnectionMySQL1(False)
 
         ' Counted on the MySQL1 connection, not on the target.
         Dim Count As Integer = CCommand.ExecScalar("SELECT COUNT(*) FROM pelanggaran", "0")
+        If Previous = CConnection.EServerType.MySQL2 Then CConnection.SetConnectionMySQL2(False)
 
         MsgBox("Jumlah Data Pelanggaran : " & Count.ToString("N0"), MsgBoxStyle.Information)
     End Sub

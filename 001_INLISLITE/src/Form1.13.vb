@@ -498,9 +498,12 @@ Partial Public Class Form1
 #End Region
 
     Private Sub LinkLabel9_LinkClicked(sender As System.Object, e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles LinkLabel9.LinkClicked
-        ' Switches to the source connection and leaves it selected after the count.
+        ' Switches to the source connection for the count, then back to the target when that was
+        ' selected, so a migration that let this click in goes on writing to the target.
+        Dim Previous As CConnection.EServerType = CConnection.ServerType
         CConnection.SetConnectionMySQL1(False)
         Dim TotalUsulan As Integer = CCommand.ExecScalar("SELECT COUNT(*) FROM requestcatalog", "0")
+        If Previous = CConnection.EServerType.MySQL2 Then CConnection.SetConnectionMySQL2(False)
         MsgBox("Jumlah Data Usulan Koleksi : " & TotalUsulan.ToString("N0"), MsgBoxStyle.Information)
     End Sub
 End Class

@@ -190,9 +190,11 @@ Partial Public Class Form1
     End Sub
 
     Private Sub LinkLabel10_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles LinkLabel10.LinkClicked
+        Dim Previous As CConnection.EServerType = CConnection.ServerType
         CConnection.SetConnectionMySQL1(False)
         ' This count comes from the first connection, so it shows the number of source rows.
         Dim ct = CInt(CCommand.ExecScalar("SELECT COUNT(*) FROM users", "0"))
+        If Previous = CConnection.EServerType.MySQL2 Then CConnection.SetConnectionMySQL2(False)
         MsgBox("Jumlah Data Users : " & ct.ToString("N0"), MsgBoxStyle.Information)
     End Sub
 
@@ -215,8 +217,10 @@ Partial Public Class Form1
 #Region "Stock Opname"
 
     Private Sub LinkLabel11_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles LinkLabel11.LinkClicked
+        Dim Previous As CConnection.EServerType = CConnection.ServerType
         CConnection.SetConnectionMySQL1(False)
         Dim ct = CInt(CCommand.ExecScalar("SELECT COUNT(*) FROM stockopnamedetail", "0"))
+        If Previous = CConnection.EServerType.MySQL2 Then CConnection.SetConnectionMySQL2(False)
         MsgBox("Jumlah Data stockopnamedetail : " & ct.ToString("N0"), MsgBoxStyle.Information)
     End Sub
 
@@ -540,8 +544,10 @@ Partial Public Class Form1
 #Region "Migrate Holidays"
 
     Private Sub LinkLabel12_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles LinkLabel12.LinkClicked
+        Dim Previous As CConnection.EServerType = CConnection.ServerType
         CConnection.SetConnectionMySQL1(False)
         Dim ct = CInt(CCommand.ExecScalar("SELECT COUNT(*) FROM holidays", "0"))
+        If Previous = CConnection.EServerType.MySQL2 Then CConnection.SetConnectionMySQL2(False)
         MsgBox("Jumlah Data Hari Libur : " & ct.ToString("N0"), MsgBoxStyle.Information)
     End Sub
 

@@ -126,12 +126,12 @@ Partial Public Class Form1
                 CConnection.SetConnectionSql(False)
                 ' LATEDAYS is the number of days from due date to actual return. For example, due
                 ' on the 3rd and returned on the 7th gives 4; an early return gives a negative
-                ' number.
+                ' number. IN_DATE IS NOT NULL is repeated so the detail rows match the grouped count.
                 Dim sqlTableOpacDetail As DataTable = CCommand.ExecDataAdapter("SELECT t_loanhist.*, DATEDIFF(day,DUE_DATE,IN_DATE) as LATEDAYS, " +
                                                                                "FULL_NAME as OPERATOR_NAME FROM t_loanhist " +
                                                                                "LEFT JOIN t_operator ON t_loanhist.OPERATOR_CODE = t_operator.OPERATOR_CODE " +
                                                                                "WHERE Member_id = " + CConnection.ParameterSymbol + "Member_id AND CAST(OUT_DATE AS DATE) = " +
-                                                                               CConnection.ParameterSymbol + "OUT_DATE", Cancel, True, Params)
+                                                                               CConnection.ParameterSymbol + "OUT_DATE AND IN_DATE IS NOT NULL", Cancel, True, Params)
 
                 Dim dvTableOpacDetail As DataView = sqlTableOpacDetail.AsDataView
 

@@ -151,7 +151,7 @@ Partial Public Class Form1
                 ElseIf JobNames = "STAF PENGAJAR" Then
                     JobId = "dosen"
                 ElseIf JobNames = "SWASTA" Then
-                    JobId = "pegawai Swasta"
+                    JobId = "pegawai swasta"
                 ElseIf JobNames = "POLISI" Then
                     JobId = "tni/polri"
                 ElseIf JobNames = "PELAJAR" Then
@@ -309,7 +309,7 @@ Partial Public Class Form1
                         alQueryCategory.Clear()
                         alQueryCategory.Add("Member_id", MemberId)
                         alQueryCategory.Add("CategoryLoan_id", dt.Rows(rowCategory)(0))
-                        alQueryCategory.Add("CreateDate", CreateDate)
+                        If Not IsDBNull(dr.GetValue(dr.GetOrdinal("ENTRY_DATE"))) Then alQueryCategory.Add("CreateDate", CreateDate)
                         alQueryCategory.Add("CreateTerminal", CreateTerminal)
                         CCommand.ExecInsertOrUpdate("memberloanauthorizecategory", alQueryCategory, CCommand.InsertOrUpdate.Insert, "")
                     Next
@@ -319,7 +319,7 @@ Partial Public Class Form1
                         alQueryLoanLoc.Clear()
                         alQueryLoanLoc.Add("LocationLoan_id", dtLk.Rows(rowLoanLoc)(0))
                         alQueryLoanLoc.Add("Member_id", MemberId)
-                        alQueryLoanLoc.Add("CreateDate", CreateDate)
+                        If Not IsDBNull(dr.GetValue(dr.GetOrdinal("ENTRY_DATE"))) Then alQueryLoanLoc.Add("CreateDate", CreateDate)
                         alQueryLoanLoc.Add("CreateTerminal", CreateTerminal)
                         CCommand.ExecInsertOrUpdate("memberloanauthorizelocation", alQueryLoanLoc, CCommand.InsertOrUpdate.Insert, "")
                     Next
@@ -523,9 +523,11 @@ Partial Public Class Form1
     End Sub
 
     Private Sub LinkLabel13_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles LinkLabel13.LinkClicked
+        Dim Previous As CConnection.EServerType = CConnection.ServerType
         CConnection.SetConnectionMySQL1(False)
         ' Counts locationloan rows on the MySQL1 connection.
         Dim count As Integer = CInt(CCommand.ExecScalar("SELECT COUNT(*) FROM locationloan", "0"))
+        If Previous = CConnection.EServerType.MySQL2 Then CConnection.SetConnectionMySQL2(False)
         MsgBox("Jumlah Data Lokasi Perpustakaan : " & count.ToString("N0"), MsgBoxStyle.Information)
     End Sub
 

@@ -12,13 +12,16 @@ Partial Public Class Form1
 
     Private Sub btConnectionTest1_Click(sender As Object, e As EventArgs) Handles btConnectionTest1.Click
         ' Switches the shared connection and then tests it; each migration sets its own connection
-        ' before use, so the switch does not affect a later run.
+        ' before use, so the switch does not affect a later run, and a target that was selected is
+        ' selected again, so a run that let this click in goes on writing to the target.
+        Dim Previous As CConnection.EServerType = CConnection.ServerType
         CConnection.SetConnectionMySQL1(False)
         If CCommand.TestConnection Then
             MsgBox("Koneksi berhasil", MsgBoxStyle.Information)
         Else
             MsgBox("Koneksi gagal!" & vbCrLf & CApplication.CurrentErrorMessage, MsgBoxStyle.Critical)
         End If
+        If Previous = CConnection.EServerType.MySQL2 Then CConnection.SetConnectionMySQL2(False)
     End Sub
 
     Private Sub btConnectionTest2_Click(sender As Object, e As EventArgs) Handles btConnectionTest2.Click
@@ -135,9 +138,9 @@ Partial Public Class Form1
                 Parameters.Add("Name", Name)
                 ' Duplicates are found by Name only; a row whose Code already exists under another
                 ' name is still inserted. The empty default means "no match", so any returned ID
-                ' counts as already present.
+                ' counts as already present. A branch marked deleted is skipped as well.
                 ItemCheck = CCommand.ExecScalarWithParameter(Parameters, "SELECT ID FROM branchs WHERE Name = " & CConnection.ParameterSymbol & "Name", "")
-                If Not String.IsNullOrEmpty(ItemCheck) Then
+                If IsDelete OrElse Not String.IsNullOrEmpty(ItemCheck) Then
                     ' Continue For jumps past the status update at the end of the loop, so the
                     ' label and bar are refreshed here as well.
                     Skipped += 1

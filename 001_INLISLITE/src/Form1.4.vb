@@ -374,6 +374,7 @@ Partial Public Class Form1
 
         Dim param1 As CTwoArraylist = New CTwoArraylist
         Dim param2 As CTwoArraylist = New CTwoArraylist
+        Dim ClearedMembers As New List(Of String)
 
         Dim cDT As Integer = dt.Rows.Count
         Dim InsertedRowCount As Integer = 0
@@ -399,7 +400,10 @@ Partial Public Class Form1
                 Dim categoryloanId As String = dt.Rows(i)("CategoryLoan_id").ToString()
                 Dim collection As String = dt.Rows(i)("ColCatName").ToString().ToLower
 
-                If cbAppend.Checked = True Then
+                ' A member's rows are cleared once, before the first of the member's rows here, so
+                ' the member's later rows in this run are kept.
+                If cbAppend.Checked = True AndAlso Not ClearedMembers.Contains(memberId) Then
+                    ClearedMembers.Add(memberId)
                     param2.Clear()
                     param2.Add("Member_id", memberId)
                     CCommand.ExecNonQuery("DELETE FROM memberloanauthorizecategory WHERE Member_id = " & CConnection.ParameterSymbol & "Member_id", param2)
@@ -492,6 +496,7 @@ Partial Public Class Form1
 
         Dim param1 As CTwoArraylist = New CTwoArraylist
         Dim param2 As CTwoArraylist = New CTwoArraylist
+        Dim ClearedMembers As New List(Of String)
 
         Dim cDT As Integer = dt.Rows.Count
         Dim InsertedRowCount As Integer = 0
@@ -515,7 +520,10 @@ Partial Public Class Form1
                 Dim LocLoanId As String = dt.Rows(i)("LocationLoan_id").ToString()
                 Dim LocLoanName As String = dt.Rows(i)("LocLoanName").ToString().ToLower
 
-                If cbAppend.Checked = True Then
+                ' A member's rows are cleared once, before the first of the member's rows here, so
+                ' the member's later rows in this run are kept.
+                If cbAppend.Checked = True AndAlso Not ClearedMembers.Contains(memberId) Then
+                    ClearedMembers.Add(memberId)
                     param2.Clear()
                     param2.Add("Member_id", memberId)
                     CCommand.ExecNonQuery("DELETE FROM memberloanauthorizelocation WHERE Member_id = " & CConnection.ParameterSymbol & "Member_id", param2)

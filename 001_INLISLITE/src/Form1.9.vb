@@ -94,9 +94,10 @@ Partial Public Class Form1
                 VALs.Add("MARC_LOC", marcLOC)
                 ' catalog_ruas rows are written only when the Catalogs update reports success.
                 If CCommand.ExecInsertOrUpdate("Catalogs", VALs, CCommand.InsertOrUpdate.Update, " WHERE ID=" & CatalogID) Then
-                    ' insert catalog_ruas
+                    ' insert catalog_ruas for the added 990 only; the 990 fields already in the
+                    ' record have their rows.
                     Dim items = (From i As MARC.VariableField In varFields
-                                Where i.Tag = "990" Select i).ToList()
+                                Where i.Tag = "990" AndAlso i Is varField Select i).ToList()
                     If Not items Is Nothing AndAlso items.Count > 0 Then
                         Dim j As Integer = 0
                         ' New rows are numbered after the catalog's highest Sequence. With a max
@@ -171,29 +172,37 @@ Partial Public Class Form1
 
     Private Sub LinkLabel1_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles LinkLabel1.LinkClicked
         ' Counts come from the MySQL1 connection, the one the migrations read from.
+        Dim Previous As CConnection.EServerType = CConnection.ServerType
         CConnection.SetConnectionMySQL1(False)
         Dim count As Integer = CInt(CCommand.ExecScalar("SELECT COUNT(*) FROM members", "0"))
+        If Previous = CConnection.EServerType.MySQL2 Then CConnection.SetConnectionMySQL2(False)
 
         MsgBox("Jumlah Anggota : " & count.ToString("N0"), MsgBoxStyle.Information)
     End Sub
 
     Private Sub LinkLabel2_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles LinkLabel2.LinkClicked
+        Dim Previous As CConnection.EServerType = CConnection.ServerType
         CConnection.SetConnectionMySQL1(False)
         Dim count As Integer = CInt(CCommand.ExecScalar("SELECT COUNT(*) FROM catalogs", "0"))
+        If Previous = CConnection.EServerType.MySQL2 Then CConnection.SetConnectionMySQL2(False)
 
         MsgBox("Jumlah Katalog : " & count.ToString("N0"), MsgBoxStyle.Information)
     End Sub
 
     Private Sub LinkLabel3_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles LinkLabel3.LinkClicked
+        Dim Previous As CConnection.EServerType = CConnection.ServerType
         CConnection.SetConnectionMySQL1(False)
         Dim count As Integer = CInt(CCommand.ExecScalar("SELECT COUNT(*) FROM collections", "0"))
+        If Previous = CConnection.EServerType.MySQL2 Then CConnection.SetConnectionMySQL2(False)
 
         MsgBox("Jumlah Koleksi : " & count.ToString("N0"), MsgBoxStyle.Information)
     End Sub
 
     Private Sub LinkLabel4_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles LinkLabel4.LinkClicked
+        Dim Previous As CConnection.EServerType = CConnection.ServerType
         CConnection.SetConnectionMySQL1(False)
         Dim count As Integer = CInt(CCommand.ExecScalar("SELECT COUNT(*) FROM collectionloanitems", "0"))
+        If Previous = CConnection.EServerType.MySQL2 Then CConnection.SetConnectionMySQL2(False)
 
         MsgBox("Jumlah Peminjaman : " & count.ToString("N0"), MsgBoxStyle.Information)
     End Sub

@@ -20,7 +20,7 @@ Public Class MigrationCatalogTests
         TestDb.Reset()
         TestDb.Exec(TestDb.OldDb, "INSERT INTO worksheets (ID, Name, Format_id) VALUES (1, 'Monograf', 1), (2, 'Bahan Kartografis', 1)")
         TestDb.Exec(TestDb.OldDb, "INSERT INTO fields (ID, Tag, Name, Fixed) VALUES (54, '300', 'Deskripsi Fisik', 0), (55, '245', 'Judul', 0)")
-        TestDb.Exec(TestDb.OldDb, "INSERT INTO worksheetfields (Worksheet_id, Field_id) VALUES (1, 54), (1, 55)")
+        TestDb.Exec(TestDb.OldDb, "INSERT INTO worksheetfields (Worksheet_id, Field_id) VALUES (2, 54), (2, 55)")
         TestDb.Exec(TestDb.OldDb, "INSERT INTO fielddatas (Field_id, Code, Name) VALUES (54, 'a', 'Jumlah'), (54, 'b', 'Ilustrasi')")
         TestDb.Exec(TestDb.OldDb, "INSERT INTO fieldindicator1s (Field_id, Code, Name) VALUES (54, '#', 'Kosong')")
         TestDb.Exec(TestDb.NewDb, "INSERT INTO fields (ID, Tag, Name) VALUES (7, '245', 'Judul')")
@@ -31,7 +31,7 @@ Public Class MigrationCatalogTests
         TestDb.Run(Form, "MigrateWorksheets", "MigrateCatalogs", "MigrateCatalogFiles")
 
         Assert.Equal({"1 MONOGRAF", "2 BAHAN KART"}, TestDb.Column(TestDb.NewDb, "SELECT CONCAT(ID, ' ', Code) FROM worksheets ORDER BY ID"))
-        Assert.Equal({"1 300", "1 245"}, TestDb.Column(TestDb.NewDb, "SELECT CONCAT(w.Worksheet_id, ' ', f.Tag) FROM worksheetfields w JOIN fields f ON w.Field_id = f.ID ORDER BY w.ID"))
+        Assert.Equal({"2 300", "2 245"}, TestDb.Column(TestDb.NewDb, "SELECT CONCAT(w.Worksheet_id, ' ', f.Tag) FROM worksheetfields w JOIN fields f ON w.Field_id = f.ID ORDER BY w.ID"))
         Assert.Equal({"a", "b"}, TestDb.Column(TestDb.NewDb, "SELECT d.Code FROM fielddatas d JOIN fields f ON d.Field_id = f.ID WHERE f.Tag = '300' ORDER BY d.ID"))
         Assert.Equal("1", TestDb.Scalar(TestDb.NewDb, "SELECT COUNT(*) FROM fieldindicator1s"))
 

@@ -18,7 +18,8 @@ Public Class MigrationCollectionTests
         TestDb.Exec(TestDb.NewDb, "INSERT INTO catalogs (ID, Title, Author, Publisher, MARC_LOC) VALUES (30, 'Ronggeng Dukuh Paruk', 'Ahmad Tohari', 'Gramedia', NULL)")
         TestDb.Exec(TestDb.OldDb, "INSERT INTO collections (ID, NomorBarcode, NoInduk, Catalog_id, Partner_id, Location_id, Rule_id, Status) VALUES (91, 'B91', 'I91', 30, 1, 1, 1, 'Tersedia')")
         TestDb.Exec(TestDb.OldDb, "INSERT INTO collections (ID, NomorBarcode, NoInduk, TITLE, AUTHOR, PUBLISHER, WORKSHEET_ID) VALUES (92, 'B92', 'I92', 'Ronggeng Dukuh Paruk', 'Ahmad Tohari', 'Gramedia', 1)")
-        TestDb.Exec(TestDb.OldDb, "INSERT INTO collections (ID, NomorBarcode, NoInduk, TITLE, AUTHOR, PUBLISHLOCATION, PUBLISHER, PUBLISHYEAR, WORKSHEET_ID) VALUES (93, 'B93', 'I93', 'Bumi manusia', 'Pramoedya', 'Jakarta', 'Hasta Mitra', '1980', 1)")
+        TestDb.Exec(TestDb.OldDb, "INSERT INTO collections (ID, NomorBarcode, NoInduk, TITLE, AUTHOR, PUBLISHLOCATION, PUBLISHER, PUBLISHYEAR, WORKSHEET_ID) VALUES " &
+                    "(93, 'B93', 'I93', 'Bumi manusia', 'Pramoedya', 'Jakarta', 'Hasta Mitra', '1980', 1), (94, 'B94', 'I94', 'Bumi manusia', 'Pramoedya', 'Jakarta', 'Hasta Mitra', '1980', 1)")
         Dim Form = TestDb.NewForm()
         TestDb.Run(Form, "MigrateCurrency", "MigratePartner", "MigrateLocation", "MigrateCollectionRules", "MigrateCollectionCategorys",
                    "MigrateCollectionMedias", "MigrateCollectionSources", "MigrateCollectionStatus")
@@ -38,7 +39,7 @@ Public Class MigrationCollectionTests
         Assert.Contains("245 $a Bumi manusia", Ruas)
         Assert.Contains("260 $a Jakarta $b Hasta Mitra $c 1980", Ruas)
         Assert.Contains("035 00000000001", Ruas)
-        Assert.Contains("990 $a I93", Ruas)
+        Assert.Equal({"990 $a I93", "990 $a I94"}, Ruas.Where(Function(r) r.StartsWith("990")))
     End Sub
 
     <Fact>

@@ -29,4 +29,14 @@ Public Class MigrationOptionsTests
         Assert.Equal({"1 Tahun Baru"}, TestDb.Column(TestDb.NewDb, "SELECT CONCAT_WS(' ', ID, Names) FROM holidays"))
     End Sub
 
+    <Fact>
+    Public Sub CountLinkShowsTheOldCountAndLeavesTheTargetSelectedForARunningMigration()
+        TestDb.Reset()
+        TestDb.Exec(TestDb.OldDb, "INSERT INTO holidays (ID, Dates, Names) VALUES (1, '2021-01-01', 'Tahun Baru'), (2, '2021-08-17', 'Kemerdekaan')")
+        Dim Form = TestDb.NewForm()
+        CConnection.SetConnectionMySQL2(False)
+        Assert.Equal("Jumlah Data Hari Libur : 2", TestDb.ClickAndReadMessage(Form, "LinkLabel12_LinkClicked"))
+        Assert.Equal("0", CCommand.ExecScalar("SELECT COUNT(*) FROM holidays", ""))
+    End Sub
+
 End Class

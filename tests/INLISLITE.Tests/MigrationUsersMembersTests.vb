@@ -6,6 +6,7 @@ Public Class MigrationUsersMembersTests
     Public Sub MigrasiUsersCopiesBranchsRolesAndUsers()
         TestDb.Reset()
         TestDb.Exec(TestDb.OldDb, "INSERT INTO branchs (ID, Code, Name, CreateBy, CreateDate) VALUES (5, 'P', 'Pusat', 'admin', '2015-03-07 14:22:10'), (6, 'C', 'Cabang', 'nobody', NULL)")
+        TestDb.Exec(TestDb.OldDb, "INSERT INTO branchs (ID, Code, Name, IsDelete) VALUES (7, 'L', 'Lama', 1)")
         TestDb.Exec(TestDb.OldDb, "INSERT INTO roles (ID, Code, Name, IsActive) VALUES (3, 'ADM', 'Administrator', 1), (4, 'OPR', 'Operator', 0)")
         TestDb.Exec(TestDb.OldDb, "INSERT INTO locationloan (ID, Name) VALUES (1, 'Ruang Baca')")
         TestDb.Exec(TestDb.OldDb, "INSERT INTO users (ID, Username, Password, Fullname, IsActive, Branch_id, Role_id, CreateBy) VALUES (1, 'admin', 'x', 'Admin', 1, 5, 3, 'admin'), (2, 'budi', 'y', 'Budi', 0, 6, 4, 'admin2')")
@@ -16,7 +17,8 @@ Public Class MigrationUsersMembersTests
         Dim Form = TestDb.NewForm()
         TestDb.Run(Form, "MigrateBranchs", "MigrateRoles", "MigrateUsers")
 
-        Assert.Contains("branchs result. Inserted : 1. Skipped : 1. Error : 0", TestDb.LogText(Form))
+        Assert.Contains("branchs result. Inserted : 1. Skipped : 2. Error : 0", TestDb.LogText(Form))
+        Assert.Equal("0", TestDb.Scalar(TestDb.NewDb, "SELECT COUNT(*) FROM branchs WHERE Name = 'Lama'"))
         Dim Pusat = TestDb.Rows(TestDb.NewDb, "SELECT CreateDate, CreateBy FROM branchs WHERE Name = 'Pusat'").Rows(0)
         Assert.Equal(#3/7/2015#, Pusat("CreateDate"))
         Assert.True(IsDBNull(Pusat("CreateBy")))
@@ -47,18 +49,18 @@ Public Class MigrationUsersMembersTests
     <Fact>
     Public Sub MigrasiAnggotaCopiesMembersWithLookupsAndAuthorizations()
         TestDb.Reset()
-        TestDb.Exec(TestDb.OldDb, "INSERT INTO collectioncategorys (ID, Code, Name) VALUES (1, 'U', 'Umum')")
-        TestDb.Exec(TestDb.OldDb, "INSERT INTO locationloan (ID, Name) VALUES (1, 'Ruang Baca')")
+        TestDb.Exec(TestDb.OldDb, "INSERT INTO collectioncategorys (ID, Code, Name) VALUES (1, 'U', 'Umum'), (2, 'R', 'Referensi')")
+        TestDb.Exec(TestDb.OldDb, "INSERT INTO locationloan (ID, Name) VALUES (1, 'Ruang Baca'), (2, 'Ruang Anak')")
         TestDb.Exec(TestDb.OldDb, "INSERT INTO members (ID, MemberNo, Fullname, DateOfBirth, IdentityType, Religion, Sex, MaritalStatus, JobName, StatusAnggota, JenisAnggota) VALUES " &
                     "(11, 'M-11', 'Siti', '1990-05-06', 'KTP', 'Islam', 'Perempuan', 'Menikah', 'Guru', 'Active', 'Umum'), (12, 'M-12', 'Andi', NULL, 'Paspor', '', 'L', 'Belum Menikah', '', 'new', '')")
-        TestDb.Exec(TestDb.OldDb, "INSERT INTO memberloanauthorizecategory (Member_id, CategoryLoan_id, RegisterDate) VALUES (11, 1, '2016-02-03')")
-        TestDb.Exec(TestDb.OldDb, "INSERT INTO memberloanauthorizelocation (Member_id, LocationLoan_id) VALUES (11, 1), (12, 99)")
+        TestDb.Exec(TestDb.OldDb, "INSERT INTO memberloanauthorizecategory (Member_id, CategoryLoan_id, RegisterDate) VALUES (11, 1, '2016-02-03'), (11, 2, '2016-02-03')")
+        TestDb.Exec(TestDb.OldDb, "INSERT INTO memberloanauthorizelocation (Member_id, LocationLoan_id) VALUES (11, 1), (12, 99), (11, 2)")
         TestDb.Exec(TestDb.NewDb, "INSERT INTO master_jenis_identitas (ID, Nama) VALUES (4, 'KTP')")
         TestDb.Exec(TestDb.NewDb, "INSERT INTO agama (ID, Name) VALUES (2, 'Islam')")
         TestDb.Exec(TestDb.NewDb, "INSERT INTO master_pekerjaan (ID, Pekerjaan) VALUES (3, 'Guru')")
         TestDb.Exec(TestDb.NewDb, "INSERT INTO status_anggota (ID, Nama) VALUES (1, 'Baru'), (2, 'Aktif')")
         TestDb.Exec(TestDb.NewDb, "INSERT INTO jenis_anggota (ID, JenisAnggota) VALUES (8, 'Umum')")
-        TestDb.Exec(TestDb.NewDb, "INSERT INTO location_library (ID, Name) VALUES (6, 'Ruang Baca')")
+        TestDb.Exec(TestDb.NewDb, "INSERT INTO location_library (ID, Name) VALUES (6, 'Ruang Baca'), (7, 'Ruang Anak')")
         TestDb.Exec(TestDb.NewDb, "INSERT INTO members (ID, MemberNo) VALUES (12, 'M-12')")
         TestDb.Exec(TestDb.NewDb, "INSERT INTO memberloanauthorizecategory (Member_id, CategoryLoan_id) VALUES (11, 77)")
 
@@ -76,9 +78,9 @@ Public Class MigrationUsersMembersTests
         Assert.Equal(8, CInt(Siti("JenisAnggota_id")))
         Assert.Equal("11.jpg", Siti("PhotoURL"))
         Assert.True(IsDBNull(TestDb.Rows(TestDb.NewDb, "SELECT Fullname FROM members WHERE ID = 12").Rows(0)(0)))
-        Dim CategoryID = TestDb.Scalar(TestDb.NewDb, "SELECT ID FROM collectioncategorys WHERE Name = 'Umum'")
-        Assert.Equal({"11 " & CategoryID & " 2016-02-03"}, TestDb.Column(TestDb.NewDb, "SELECT CONCAT(Member_id, ' ', CategoryLoan_id, ' ', DATE(CreateDate)) FROM memberloanauthorizecategory"))
-        Assert.Equal({"11 6"}, TestDb.Column(TestDb.NewDb, "SELECT CONCAT(Member_id, ' ', LocationLoan_id) FROM memberloanauthorizelocation"))
+        Dim CategoryIDs = TestDb.Column(TestDb.NewDb, "SELECT ID FROM collectioncategorys WHERE Name IN ('Umum', 'Referensi') ORDER BY Name = 'Referensi'")
+        Assert.Equal({"11 " & CategoryIDs(0) & " 2016-02-03", "11 " & CategoryIDs(1) & " 2016-02-03"}, TestDb.Column(TestDb.NewDb, "SELECT CONCAT(Member_id, ' ', CategoryLoan_id, ' ', DATE(CreateDate)) FROM memberloanauthorizecategory ORDER BY ID"))
+        Assert.Equal({"11 6", "11 7"}, TestDb.Column(TestDb.NewDb, "SELECT CONCAT(Member_id, ' ', LocationLoan_id) FROM memberloanauthorizelocation ORDER BY LocationLoan_id"))
     End Sub
 
 End Class

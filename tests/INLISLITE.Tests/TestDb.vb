@@ -85,6 +85,25 @@ Public Module TestDb
         Next
     End Sub
 
+    ''' <summary>
+    ''' Runs one of Form1's event handlers as its click does, closes the message box it shows, and
+    ''' gives that box's text (Mono keeps it in the box's msgbox_text field).
+    ''' </summary>
+    Public Function ClickAndReadMessage(Form As Form1, Handler As String) As String
+        Dim Message As String = Nothing
+        Dim Closer As New Timer With {.Interval = 100}
+        AddHandler Closer.Tick, Sub()
+                                    For Each Box As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) Not TypeOf f Is Form1).ToList
+                                        Message = Box.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(Box)
+                                        Box.Close()
+                                    Next
+                                End Sub
+        Closer.Start()
+        GetType(Form1).GetMethod(Handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Form, {Nothing, Nothing})
+        Closer.Stop()
+        Return Message
+    End Function
+
     ''' <summary>The text of the day's log file.</summary>
     Public Function TodaysLog() As String
         Return IO.File.ReadAllText(IO.Path.Combine(CApplication.LogPath, Format(Now.Date, "yyyyMMdd") & "." & CApplication.LogExt))
