@@ -2272,7 +2272,10 @@ namespace MARC
                     
                 }
 
-                fieldText = Util.CollapseSpaces(fieldText.TrimEnd());
+                // The two indicator positions are kept as they are; collapsing them with the rest
+                // would trim a blank first indicator away and shift the second out of place.
+                int indicatorLength = Math.Min(2, fieldText.Length);
+                fieldText = fieldText.Substring(0, indicatorLength) + Util.CollapseSpaces(fieldText.Substring(indicatorLength).TrimEnd());
 
                 // Three characters or fewer cannot hold indicators plus a subfield, so the field
                 // is dropped.

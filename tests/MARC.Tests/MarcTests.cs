@@ -46,7 +46,9 @@ public class MarcTests
         var converter = new MarcConverter();
         var leader = new RecordFactory.ListLeader();
         MarcConverter.SetLeaderValue(leader, true, 1);
-        string marc = converter.ConvertAsMARC(leader, Sample(), MarcConverter.MARCFORMAT.LOC, 1);
+        var sample = Sample();
+        sample.VariableField.Single(f => f.Tag == "084").Indicator2 = "4";
+        string marc = converter.ConvertAsMARC(leader, sample, MarcConverter.MARCFORMAT.LOC, 1);
         Assert.EndsWith("\u001e\u001d", marc);
         Assert.Equal(marc.Length, int.Parse(marc.Substring(0, 5)));
         Assert.Equal("nam", marc.Substring(5, 3));
@@ -55,6 +57,7 @@ public class MarcTests
 
         var back = converter.ConvertAsRecord(marc, "\u001e", "\u001f", MarcConverter.MARCFORMAT.LOC);
         Assert.Equal("$aLaskar pelangi$cAndrea", back.VariableField.Single(f => f.Tag == "245").Value);
+        Assert.Equal("#4", back.VariableField.Single(f => f.Tag == "084").Indicator1 + back.VariableField.Single(f => f.Tag == "084").Indicator2);
         Assert.Equal(new[] { "z 9", "a 2005012345" }, back.VariableField.Single(f => f.Tag == "010").DataFields.Select(d => d.Tag + " " + d.Value));
     }
 
