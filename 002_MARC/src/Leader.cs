@@ -71,7 +71,7 @@ namespace MARC
         {
             // This placeholder is exactly 5 characters, matching Length. Nothing in this class
             // replaces it with the real record length.
-            var dataField1 = new DataField
+            var recordLengthField = new DataField
             {
                 Name = "Record Length",
                 Fixed = true,
@@ -79,7 +79,7 @@ namespace MARC
                 Repeatable = false,
                 Value = "[LEN]"
             };
-            var dataField2 = new DataField
+            var recordStatusField = new DataField
             {
                 Name = "Record Status",
                 Fixed = true,
@@ -87,7 +87,7 @@ namespace MARC
                 Repeatable = false,
                 Value = Code(recordstatus)
             };
-            var dataField3 = new DataField
+            var typeOfRecordField = new DataField
             {
                 Name = "Type of record",
                 Fixed = true,
@@ -95,7 +95,7 @@ namespace MARC
                 Repeatable = false,
                 Value = Code(typeofrecord)
             };
-            var dataField4 = new DataField
+            var bibliographicLevelField = new DataField
             {
                 Name = "Bibliographic level",
                 Fixed = true,
@@ -105,7 +105,7 @@ namespace MARC
             };
             // None has no Description, so Code returns "None". Replacing it with a space makes the
             // default value a blank position.
-            var dataField5 = new DataField
+            var typeOfControlField = new DataField
             {
                 Name = "Type of control",
                 Fixed = true,
@@ -113,7 +113,7 @@ namespace MARC
                 Repeatable = false,
                 Value = Code(typeofcontrol).Replace("None", " ")
             };
-            var dataField6 = new DataField
+            var characterCodingSchemeField = new DataField
             {
                 Name = "Character coding scheme",
                 Fixed = true,
@@ -121,7 +121,7 @@ namespace MARC
                 Repeatable = false,
                 Value = Code(charactercodingscheme).Replace("None", " ")
             };
-            var dataField7 = new DataField
+            var indicatorCountField = new DataField
             {
                 Name = "Indicator count",
                 Fixed = true,
@@ -129,7 +129,7 @@ namespace MARC
                 Repeatable = false,
                 Value = Code(indicatorcount)
             };
-            var dataField8 = new DataField
+            var subfieldCodeCountField = new DataField
             {
                 Name = "Subfield code count",
                 Fixed = true,
@@ -138,7 +138,7 @@ namespace MARC
                 Value = Code(subfieldcodecount)
             };
             // The same 5-character placeholder width as the record length.
-            var dataField9 = new DataField
+            var baseAddressOfDataField = new DataField
             {
                 Name = "Base Address Of Data",
                 Fixed = true,
@@ -146,7 +146,7 @@ namespace MARC
                 Repeatable = false,
                 Value = "[BAD]"
             };
-            var dataField10 = new DataField
+            var encodingLevelField = new DataField
             {
                 Name = "Encoding level",
                 Fixed = true,
@@ -154,7 +154,7 @@ namespace MARC
                 Repeatable = false,
                 Value = Code(encodinglevel).Replace("None", " ")
             };
-            var dataField11 = new DataField
+            var descriptiveCatalogingFormField = new DataField
             {
                 Name = "Descriptive cataloging form",
                 Fixed = true,
@@ -162,7 +162,7 @@ namespace MARC
                 Repeatable = false,
                 Value = Code(descriptivecatalogingform).Replace("None", " ")
             };
-            var dataField12 = new DataField
+            var multipartResourceRecordLevelField = new DataField
             {
                 Name = "Multipart resource record level",
                 Fixed = true,
@@ -170,7 +170,7 @@ namespace MARC
                 Repeatable = false,
                 Value = Code(multipartresourcerecordlevel).Replace("None", " ")
             };
-            var dataField13 = new DataField
+            var lengthOfTheLengthOfFieldPortionField = new DataField
             {
                 Name = "Length of the length-of-field portion",
                 Fixed = true,
@@ -178,7 +178,7 @@ namespace MARC
                 Repeatable = false,
                 Value = Code(lengthofthelengthoffieldportion)
             };
-            var dataField14 = new DataField
+            var lengthOfTheStartingCharacterPositionPortionField = new DataField
             {
                 Name = "Length of the starting-character-position portion",
                 Fixed = true,
@@ -186,7 +186,7 @@ namespace MARC
                 Repeatable = false,
                 Value = Code(lengthofthestartingcharacterpositionportion)
             };
-            var dataField15 = new DataField
+            var lengthOfTheImplementationDefinedPortionField = new DataField
             {
                 Name = "Length of the implementation-defined portion",
                 Fixed = true,
@@ -194,7 +194,7 @@ namespace MARC
                 Repeatable = false,
                 Value = Code(lengthoftheimplementationdefinedportion)
             };
-            var dataField16 = new DataField
+            var undefinedField = new DataField
             {
                 Name = "Undefined",
                 Fixed = true,
@@ -204,7 +204,7 @@ namespace MARC
             };
             // Declared widths sum to 24: 5 + 7×1 + 5 + 7×1. Reordering this list moves values to
             // other header positions.
-            DataFields = new List<DataField> { dataField1, dataField2, dataField3, dataField4, dataField5, dataField6, dataField7, dataField8, dataField9, dataField10, dataField11, dataField12, dataField13, dataField14, dataField15, dataField16 };
+            DataFields = new List<DataField> { recordLengthField, recordStatusField, typeOfRecordField, bibliographicLevelField, typeOfControlField, characterCodingSchemeField, indicatorCountField, subfieldCodeCountField, baseAddressOfDataField, encodingLevelField, descriptiveCatalogingFormField, multipartResourceRecordLevelField, lengthOfTheLengthOfFieldPortionField, lengthOfTheStartingCharacterPositionPortionField, lengthOfTheImplementationDefinedPortionField, undefinedField };
         }
 
         /// <summary>
