@@ -173,7 +173,6 @@ namespace MARC
             SubRuas = SubRuas.SafeTrim();
 
             // start casting variable
-            String tagData = String.Empty;
             if (SubRuas.Length == 0) return new ArrayList();
             List<VariableField> variableFields = marcInfo.VariableField.Where(p => p.Tag == tag).ToList();
             // end casting variable
@@ -238,7 +237,6 @@ namespace MARC
             SubRuas = SubRuas.SafeTrim();
 
             // start casting variable
-            String tagData = String.Empty;
             if (SubRuas.Length == 0) return new DataTable();
             List<VariableField> variableFields = marcInfo.VariableField.Where(p => p.Tag == tag).ToList();
             // end casting variable

@@ -39,7 +39,7 @@ namespace MARC
         /// <returns></returns>
         public String ConvertAsMARC(RecordFactory.ListLeader ListLeader, IList<ControlField> controlField, IList<VariableField> variableFields, MARCFORMAT Format, int WorksheetID)
         {
-            if (Format == MARC.MarcConverter.MARCFORMAT.VELNEDOR)
+            if (Format == MARCFORMAT.VELNEDOR)
             {
 
                 return TheRecordFactory.BuildRecord(ListLeader, controlField, variableFields, Format, WorksheetID).MARCCode;
@@ -315,7 +315,7 @@ namespace MARC
 
                 var leader = xn.SelectSingleNode("leader");
                 // A record without a leader element throws here.
-                string nitem = leader.InnerText;
+                string leaderText = leader.InnerText;
                 List<ControlField> listControlField = new List<ControlField>();
                 //control field
                 XmlNodeList controlfields = xn.SelectNodes("controlfield");
@@ -364,19 +364,18 @@ namespace MARC
                 // writes, keeps worksheet 1's values: new, type a and level m.
                 RecordFactory.ListLeader rl = new RecordFactory.ListLeader();
                 SetLeaderValue(rl, true, 1);
-                if (nitem.Length >= 20)
+                if (leaderText.Length >= 20)
                 {
-                    rl.recordstatus = Leader.FromCode(nitem.Substring(5, 1), rl.recordstatus);
-                    rl.typeofrecord = Leader.FromCode(nitem.Substring(6, 1), rl.typeofrecord);
-                    rl.bibliographiclevel = Leader.FromCode(nitem.Substring(7, 1), rl.bibliographiclevel);
-                    rl.typeofcontrol = Leader.FromCode(nitem.Substring(8, 1), rl.typeofcontrol);
-                    rl.charactercodingscheme = Leader.FromCode(nitem.Substring(9, 1), rl.charactercodingscheme);
-                    rl.encodinglevel = Leader.FromCode(nitem.Substring(17, 1), rl.encodinglevel);
-                    rl.descriptivecatalogingform = Leader.FromCode(nitem.Substring(18, 1), rl.descriptivecatalogingform);
-                    rl.multipartresourcerecordlevel = Leader.FromCode(nitem.Substring(19, 1), rl.multipartresourcerecordlevel);
+                    rl.recordstatus = Leader.FromCode(leaderText.Substring(5, 1), rl.recordstatus);
+                    rl.typeofrecord = Leader.FromCode(leaderText.Substring(6, 1), rl.typeofrecord);
+                    rl.bibliographiclevel = Leader.FromCode(leaderText.Substring(7, 1), rl.bibliographiclevel);
+                    rl.typeofcontrol = Leader.FromCode(leaderText.Substring(8, 1), rl.typeofcontrol);
+                    rl.charactercodingscheme = Leader.FromCode(leaderText.Substring(9, 1), rl.charactercodingscheme);
+                    rl.encodinglevel = Leader.FromCode(leaderText.Substring(17, 1), rl.encodinglevel);
+                    rl.descriptivecatalogingform = Leader.FromCode(leaderText.Substring(18, 1), rl.descriptivecatalogingform);
+                    rl.multipartresourcerecordlevel = Leader.FromCode(leaderText.Substring(19, 1), rl.multipartresourcerecordlevel);
                 }
-                Record record = TheRecordFactory.BuildRecord(rl, (IList<ControlField>)listControlField, (IList<VariableField>)listVariableField, MARCFORMAT.LOC, 1);
-                String tetx = record.MARCCode;
+                Record record = TheRecordFactory.BuildRecord(rl, listControlField, listVariableField, MARCFORMAT.LOC, 1);
 
                 records.Add(record);
             }
@@ -395,7 +394,6 @@ namespace MARC
             XmlDocument x = new XmlDocument();
             x.XmlResolver = null;
             XslCompiledTransform TheXSLT = new XslCompiledTransform();
-            System.Text.ASCIIEncoding enc = new System.Text.ASCIIEncoding();
             System.IO.StringWriter writer = new System.IO.StringWriter();
             // The XSL path is resolved against the current web request, so this only works inside
             // an ASP.NET request.
@@ -458,7 +456,7 @@ namespace MARC
             {
                 // A failed parse gives null, which GetMARCXML21 turns into an empty recordData
                 // document.
-                Record rb = ConvertAsRecord(TransactionXML, Char.ConvertFromUtf32(030), Char.ConvertFromUtf32(31), MARCFORMAT.LOC);
+                Record rb = ConvertAsRecord(TransactionXML, Char.ConvertFromUtf32(30), Char.ConvertFromUtf32(31), MARCFORMAT.LOC);
                 stringResult = GetMARCXML21(rb);
             }
             return stringResult;
@@ -577,7 +575,7 @@ namespace MARC
         {
             // Same as the list-based overload, taking control and variable fields from an existing
             // record.
-            if (Format == MARC.MarcConverter.MARCFORMAT.VELNEDOR)
+            if (Format == MARCFORMAT.VELNEDOR)
             {
                 return TheRecordFactory.BuildRecord(ListLeader,
                     record.ControlField,

@@ -247,9 +247,8 @@ namespace MARC
                 // Every fixed field is padded to its full length before the repair pass. The
                 // repair code reads positions with Substring, and a shorter value would throw
                 // there.
-                foreach (var ConFld in controlFields)
+                foreach (var field in controlFields)
                 {
-                    ControlField field = ConFld;
                     switch (field.Tag)
                     {
                         case "006": field.Value = FixingLength(field.Value, 18);
@@ -329,9 +328,8 @@ namespace MARC
                     }
                 }
                 //Repair the fixed fields
-                foreach (var ConFld in controlFields)
+                foreach (var field in controlFields)
                 {
-                    ControlField field = ConFld;
                     switch (field.Tag)
                     {
                         case "006":
@@ -1768,9 +1766,8 @@ namespace MARC
                 }
 
                     // Repair the variable field indicators
-                    foreach (var varFld in variableFields)
+                    foreach (var variableField in variableFields)
                     {
-                        VariableField variableField = varFld;
                         switch (variableField.Tag)
                         {
                             //024
@@ -2037,8 +2034,8 @@ namespace MARC
 
             // The base address is the leader plus the directory plus one delimiter. A 24-character
             // leader and three 12-character entries give 60 + 1 = 61, written as "00061".
-            string nounticode = aRecord.Leader.Value + aRecord.TheDirectory.Value;
-            int length = nounticode.Length + 1;
+            string leaderAndDirectory = aRecord.Leader.Value + aRecord.TheDirectory.Value;
+            int length = leaderAndDirectory.Length + 1;
 
 
             var sb = new StringBuilder();
@@ -2046,9 +2043,8 @@ namespace MARC
             sb.Append(aRecord.Leader.Value.Replace("[BAD]", length.ToString("00000")));
             sb.Append(aRecord.TheDirectory.Value);
 
-            foreach (var fld in aRecord.ControlField)
+            foreach (var field in aRecord.ControlField)
             {
-                ControlField field = fld;
                 // Blank control fields are skipped here for the same reason they were left out of
                 // the directory.
                 if (field.Value.Trim().Length == 0) continue;
@@ -2057,9 +2053,8 @@ namespace MARC
                 sb.Append(field.Value);
             }
 
-            foreach (var fld in aRecord.VariableField)
+            foreach (var field in aRecord.VariableField)
             {
-                VariableField field = fld;
                 string subFieldIndicator = "";
                 if(SourceFormat == MarcConverter.MARCFORMAT.LOC)
                 {
@@ -2337,7 +2332,7 @@ namespace MARC
                 Value = str2.Substring(1).Replace(char.ConvertFromUtf32(30),"").Replace(char.ConvertFromUtf32(31), "").Trim()
             }).ToList();
 
-            return dataFields.ToList();
+            return dataFields;
         }
 
         /// <summary>
@@ -2427,18 +2422,15 @@ namespace MARC
 
         private static IList<DataField> BuildDataField(string text, string SubFieldDelimiter)
         {            
-            var strVal = text;
-            var subFieldDelimiter = SubFieldDelimiter;
-
             // Empty pieces, such as the one before a leading delimiter, are skipped. Every other
             // piece has at least one character for its code.
-            var dataFields = strVal.Split(char.Parse(subFieldDelimiter)).Where(str2 => str2.Length > 0).Select(str2 => new DataField
+            var dataFields = text.Split(char.Parse(SubFieldDelimiter)).Where(str2 => str2.Length > 0).Select(str2 => new DataField
             {
                 Tag = str2.Substring(0, 1),
                 Value = str2.Substring(1, str2.Length - 1)
             }).ToList();
 
-            return dataFields.ToList();
+            return dataFields;
         }
 
         /// <summary>
