@@ -1,6 +1,4 @@
 Imports MARC
-Imports MARC.Utility
-Imports MARC.Singlify
 Imports VB = Microsoft.VisualBasic
 Imports System.Text.RegularExpressions
 Imports System.Data.Odbc

@@ -1,6 +1,5 @@
 Imports MySql.Data.MySqlClient
 Imports System.Security.Cryptography
-Imports MarcEditor
 Imports System.Collections.Generic
 Imports System
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
