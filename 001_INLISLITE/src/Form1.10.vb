@@ -30,13 +30,10 @@ Partial Public Class Form1
         CConnection.SetConnectionMySQL2(False)
         Dim Parameters As New CTwoArraylist
         Dim AssignQuery As New CTwoArraylist
-        Dim tmpAssignQuery As New CTwoArraylist
-        Dim tmpExpQuery As New CTwoArraylist
         Dim iData As Integer = dt.Rows.Count
         Dim iInserted As Integer = 0
         Dim iSkipped As Integer = 0
         Dim iError As Integer = 0
-        Dim mc As New MARC.MarcConverter
         For i As Integer = 0 To iData - 1
             If IsCancel Then Exit For
             Try
@@ -502,7 +499,7 @@ Partial Public Class Form1
                             Parameters.Clear()
                             Parameters.Add("Field_id", id_field)
                             Parameters.Add("Worksheet_id", ID)
-                            Dim resultWorksheetsFields As Boolean = CCommand.ExecInsertOrUpdate("worksheetfields", Parameters, CCommand.InsertOrUpdate.Insert, "")
+                            CCommand.ExecInsertOrUpdate("worksheetfields", Parameters, CCommand.InsertOrUpdate.Insert, "")
 
                         End If
                     Next

@@ -172,7 +172,7 @@ Partial Public Class Form1
         CConnection.SetConnectionMySQL2()
 
         '...start inserting
-        Dim arraL As New CTwoArraylist : Dim arraW As New CTwoArraylist
+        Dim arraL As New CTwoArraylist
         Dim rowsCount As Integer = dtSource.Rows.Count
 
         Dim intInserted As Integer = 0 : Dim intSkip As Integer = 0 : Dim intError As Integer = 0
@@ -191,7 +191,6 @@ Partial Public Class Form1
                 If Not String.IsNullOrEmpty(TransactionDate) Then
                     TransactionDate = String.Format("{0:yyyy-MM-dd}", CDate(TransactionDate))
                 End If
-                Dim Description As String = "MIGRATION CALLNUMBER"
 
                 arraL.Clear()
 

@@ -46,7 +46,6 @@ Partial Public Class Form1
         Dim LibraryIDDefault As String = CCommand.ExecScalar("SELECT ID FROM locations WHERE Name='Perpustakaan Pusat'", "")
 
         Dim valueArray As New CTwoArraylist
-        Dim valueArrayCheck As New CTwoArraylist
 
 
         Dim cMember As Integer = dt.Rows.Count
@@ -73,8 +72,6 @@ Partial Public Class Form1
                     Dim PendidikanTerakhir As String = ""
                     Dim JenisKelamin As String = ""
                     Dim Alamat As String = udt.Rows(0)("Address").ToString
-                    Dim Deskripsi As String = ""
-                    Dim LocationLoans_Id As String = ""
                     Dim TujuanKunjungan As String = ""
 
                     Dim CreateBy As String = ""

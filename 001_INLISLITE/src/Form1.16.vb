@@ -15,8 +15,6 @@ Partial Public Class Form1
         SQL = "SELECT ID FROM location_library WHERE ID=1"
         Dim dtLk As DataTable = CCommand.ExecDataAdapter(SQL, False, False, Nothing)
 
-        Dim AppPath As String = CApplication.GetApplicationDirectoryPath
-        Dim PhotoMemberPath As String = AppPath & "members/"
 
         ' Replace mode clears the child grant tables before members. It then resets each
         ' AUTO_INCREMENT to 1, so new member IDs start again from 1.
@@ -180,7 +178,6 @@ Partial Public Class Form1
                 Dim CardNo As String = dr.GetValue(dr.GetOrdinal("MEMBER_ID")).ToString.Trim
                 ' Every migrated member is recorded with the "baru" application type.
                 Dim PermohonanName As String = "baru"
-                Dim LevelId As String = "baru"
 
                 Dim JenisAnggota As String = "umum"
                 Dim JenisAnggotaNow As String = "umum"
@@ -302,7 +299,6 @@ Partial Public Class Form1
                     ' only the new member's ID while nothing else inserts into members during the
                     ' run.
                     Dim MemberId As String = CCommand.ExecScalar("SELECT MAX(ID) FROM members", "")
-                    Dim UserId As String = MemberId
                     'proses insert member loan category
                     Dim alQueryCategory As New CTwoArraylist
                     For rowCategory As Integer = 0 To dt.Rows.Count - 1

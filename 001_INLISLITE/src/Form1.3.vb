@@ -243,10 +243,7 @@ Partial Public Class Form1
                         cst.Add("User_id", User_id)
                         cst.Add("LocLib_id", LocLib_id)
 
-                        Dim berhasil As Boolean = CCommand.ExecInsertOrUpdate("userloclibforcol", cst, CCommand.InsertOrUpdate.Insert, "")
-                        If berhasil Then
-                        Else
-                        End If
+                        CCommand.ExecInsertOrUpdate("userloclibforcol", cst, CCommand.InsertOrUpdate.Insert, "")
                     End If
                 Next
 

@@ -123,7 +123,7 @@ Partial Public Class Form1
                 Dim MotherMaidenName As String = dt.Rows(i)("MotherMaidenName").ToString()
                 Dim email As String = dt.Rows(i)("Email").ToString()
                 Dim JenisPermohonan As String = dt.Rows(i)("JenisPermohonan").ToString().ToLower()
-                Dim JenisAnggota As String = dt.Rows(i)("JenisAnggota").ToString().ToLower().ToLower()
+                Dim JenisAnggota As String = dt.Rows(i)("JenisAnggota").ToString().ToLower()
                 Dim StatusAnggota As String = dt.Rows(i)("StatusAnggota").ToString().ToLower()
                 ' Source status words are translated to the names used in the new status table.
                 ' Any other value is looked up as it stands.

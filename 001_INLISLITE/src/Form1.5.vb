@@ -139,8 +139,7 @@ Partial Public Class Form1
                         CTwo.Add("MARC_LOC", MARCLOC)
                         ' The result is ignored. A row left with a NULL MARC_LOC is regenerated
                         ' later by FillMARCLOC in the main loop.
-                        If ExecInsertOrUpdate("Catalogs", CTwo, CCommand.InsertOrUpdate.Update, " WHERE ID=" & CatalogID) Then
-                        End If
+                        ExecInsertOrUpdate("Catalogs", CTwo, CCommand.InsertOrUpdate.Update, " WHERE ID=" & CatalogID)
                     Next
 
                 Catch ex As Exception

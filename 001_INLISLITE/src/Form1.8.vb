@@ -94,7 +94,7 @@ Partial Public Class Form1
         Dim AHTCat As New CTwoArraylist
         Dim AHTData As New CTwoArraylist
         Dim AHTMARC As New CTwoArraylist
-        Dim ahtParMARC, ahtDetMARC As New CTwoArraylist
+        Dim ahtDetMARC As New CTwoArraylist
 
         rowCount = dt.Rows.Count
         insertCount = 0

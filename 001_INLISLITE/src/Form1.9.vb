@@ -233,7 +233,6 @@ Partial Public Class Form1
         Dim htUsers As Hashtable = CCommand.ExecDataReaderHT("SELECT LOWER(UserName),ID FROM users")
         Dim htBranch As Hashtable = CCommand.ExecDataReaderHT("SELECT LOWER(Name),ID FROM branchs")
         Dim VALs As New CTwoArraylist
-        Dim RuasVALs As New CTwoArraylist
 
         Dim maxRows As Integer = dt.Rows.Count
         Dim isExist As Integer = 0
@@ -365,7 +364,6 @@ Partial Public Class Form1
         CConnection.SetConnectionMySQL2(False)
         Dim htUsers As Hashtable = CCommand.ExecDataReaderHT("SELECT LOWER(UserName),ID FROM users")
         Dim VALs As New CTwoArraylist
-        Dim RuasVALs As New CTwoArraylist
 
         Dim maxRows As Integer = dt.Rows.Count
         Dim isExist As Integer = 0
