@@ -95,11 +95,10 @@ Public Class CConfig
     Public Shared Function SetApplicationConfig(ByVal Path As String, ByVal ParameterName As String, ByVal ParameterValue As String) As Boolean
         Try
             Dim Lines() As String
-            Dim Temp, TargetLine As String
+            Dim TargetLine As String
             Dim Pos As Integer
             Dim TargetLs() As String
-            Temp = Path
-            TargetLine = System.IO.File.ReadAllText(Temp)
+            TargetLine = System.IO.File.ReadAllText(Path)
 
             TargetLine = CCryptography.Rijndael.Decrypt(TargetLine, SavedKeyApplicationSetting, SavedIVApplicationSetting)
             Lines = Strings.Split(TargetLine, vbLf)
@@ -108,7 +107,7 @@ Public Class CConfig
                     TargetLs = Strings.Split(Lines(Pos), "=") ' break a particular line into pieces
                     TargetLine = TargetLine.Replace(Lines(Pos), TargetLs(0) & "=" & ParameterValue) ' build a new line
 
-                    System.IO.File.WriteAllText(Temp, CCryptography.Rijndael.Encrypt(TargetLine, SavedKeyApplicationSetting, SavedIVApplicationSetting, "", ""))
+                    System.IO.File.WriteAllText(Path, CCryptography.Rijndael.Encrypt(TargetLine, SavedKeyApplicationSetting, SavedIVApplicationSetting, "", ""))
                     Exit For
                 End If
             Next

@@ -65,7 +65,7 @@ Public Class CConnection
                 ConnectionStringMySQL2 = ConnectionStringMySQL
 
             Case EServerType.SQL2005
-                ParameterSymbol = "@" 'set parameter symbol
+                ParameterSymbol = ParameterSymbolMsSQL 'set parameter symbol
                 ConnectionStringMsSQL = "data source=" + ServerAddress + ";persist security info=True;initial catalog=" + DatabaseName + ";user id=" + UserName + ";password=" + Password
         End Select
 
@@ -77,8 +77,7 @@ Public Class CConnection
             ParameterSymbol = ParameterSymbolMySQL
             ConnectionStringMySQL = ConnectionStringMySQL1
         Else
-            Dim ApplicationConfig As New Hashtable
-            ApplicationConfig = CConfig.GetApplicationConfigHT(CApplication.ApplicationConnectionPathMySQL1)
+            Dim ApplicationConfig As Hashtable = CConfig.GetApplicationConfigHT(CApplication.ApplicationConnectionPathMySQL1)
 
             SetConnectionString(EServerType.MySQL1, ApplicationConfig("ServerName"), ApplicationConfig("DatabaseName"), ApplicationConfig("UserName"), ApplicationConfig("Password"), ApplicationConfig("Port"))
         End If
@@ -90,8 +89,7 @@ Public Class CConnection
             ParameterSymbol = ParameterSymbolMySQL
             ConnectionStringMySQL = ConnectionStringMySQL2
         Else
-            Dim ApplicationConfig As New Hashtable
-            ApplicationConfig = CConfig.GetApplicationConfigHT(CApplication.ApplicationConnectionPathMySQL2)
+            Dim ApplicationConfig As Hashtable = CConfig.GetApplicationConfigHT(CApplication.ApplicationConnectionPathMySQL2)
 
             SetConnectionString(EServerType.MySQL2, ApplicationConfig("ServerName"), ApplicationConfig("DatabaseName"), ApplicationConfig("UserName"), ApplicationConfig("Password"), ApplicationConfig("Port"))
         End If
@@ -102,8 +100,7 @@ Public Class CConnection
             ServerType = EServerType.SQL2005
             ParameterSymbol = ParameterSymbolMsSQL
         Else
-            Dim ApplicationConfig As New Hashtable
-            ApplicationConfig = CConfig.GetApplicationConfigHT(CApplication.ApplicationConnectionPathMsSQL)
+            Dim ApplicationConfig As Hashtable = CConfig.GetApplicationConfigHT(CApplication.ApplicationConnectionPathMsSQL)
 
             SetConnectionString(EServerType.SQL2005, ApplicationConfig("ServerName"), ApplicationConfig("DatabaseName"), ApplicationConfig("UserName"), ApplicationConfig("Password"), ApplicationConfig("Port"))
         End If

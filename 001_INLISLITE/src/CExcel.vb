@@ -4,8 +4,6 @@ Imports System.Data.OleDb
 
 Public Class CExcel
     Public Shared Function ExcelToDataTable(ByVal FileName As String, Optional SQLWHERE As String = "") As DataTable
-        Dim FilePath As String = FileName
-        Dim TableName As String = "Terms"
         Dim SheetName As String = "Sheet1"
         ' The Jet Excel provider addresses a whole worksheet by its name followed by "$", so
         ' "Sheet1" becomes "Sheet1$".
@@ -15,7 +13,7 @@ Public Class CExcel
         ' Assumes field names are in the first row.
         Dim connection_string As String = _
             "Provider=Microsoft.Jet.OLEDB.4.0;" & _
-            "Data Source=" & FilePath & ";Extended Properties=""Excel 8.0;HDR=Yes;IMEX=1"""
+            "Data Source=" & FileName & ";Extended Properties=""Excel 8.0;HDR=Yes;IMEX=1"""
 
         ' Select the data from Sheet1 of the workbook.
         Dim select_command As String = _
@@ -46,16 +44,13 @@ Public Class CExcel
             ' Columns added by name alone are typed String, so every cell value is stored as text.
             For i As Integer = 0 To excel_reader.FieldCount - 1
                 dt.Columns.Add(excel_reader.GetName(i))
-                dt.Columns(i).ColumnName = dt.Columns(i).ColumnName
             Next
-            Dim C As Integer = 0
             While (excel_reader.Read)
                 new_row = dt.NewRow
                 For i As Integer = 0 To excel_reader.FieldCount - 1
                     new_row(i) = excel_reader(i)
                 Next
                 dt.Rows.Add(new_row)
-                C += 1
             End While
 
             excel_reader.Close()
