@@ -95,7 +95,7 @@ Partial Public Class Form1
         ExecNonQuery("UPDATE fielddatas SET Delimiter=' : ' WHERE Field_id=54 AND Code='b'", Nothing)
         ExecNonQuery("UPDATE fielddatas SET Delimiter=' ; ' WHERE Field_id=54 AND Code='c'", Nothing)
 
-        Dim Record As MarcConverter = New MarcConverter
+        Dim Converter As MarcConverter = New MarcConverter
         Dim CTwo As New CTwoArraylist
         ' The bulk fill runs only when the column was just created. If the column already existed,
         ' rows with an empty MARC_LOC are filled one by one through FillMARCLOC in the main loop.
@@ -127,13 +127,13 @@ Partial Public Class Form1
                         If String.IsNullOrEmpty(MARC) Then Continue For
 
                         ' Source MARC uses "^" between fields and "$" before subfield codes.
-                        Dim m = Record.ConvertAsRecord(MARC, "^", "$", MarcConverter.MARCFORMAT.VELNEDOR)
+                        Dim m = Converter.ConvertAsRecord(MARC, "^", "$", MarcConverter.MARCFORMAT.VELNEDOR)
                         If m Is Nothing Then Continue For
 
                         Dim Leader As New RecordFactory.ListLeader
                         MarcConverter.SetLeaderValue(Leader, False, WorksheetID)
 
-                        Dim MARCLOC As String = Record.ConvertAsMARC(Leader, m, MarcConverter.MARCFORMAT.LOC, WorksheetID)
+                        Dim MARCLOC As String = Converter.ConvertAsMARC(Leader, m, MarcConverter.MARCFORMAT.LOC, WorksheetID)
 
                         CTwo.Clear()
                         CTwo.Add("MARC_LOC", MARCLOC)
@@ -418,7 +418,7 @@ Partial Public Class Form1
                 If ExecInsertOrUpdate("catalogs", CTwo, CCommand.InsertOrUpdate.Insert, "") Then
                     '''Inserting Subfields
 
-                    Dim m = Record.ConvertAsRecord(MARCLOC, Char.ConvertFromUtf32(30), Char.ConvertFromUtf32(31), MarcConverter.MARCFORMAT.LOC)
+                    Dim m = Converter.ConvertAsRecord(MARCLOC, Char.ConvertFromUtf32(30), Char.ConvertFromUtf32(31), MarcConverter.MARCFORMAT.LOC)
                     ' The catalog row stays inserted but gets no fields and is not counted.
                     ' Continue For also skips the status update at the end of the loop.
                     If m Is Nothing Then
@@ -545,15 +545,15 @@ Partial Public Class Form1
         Dim MARC As String = CCommand.ExecScalar("SELECT MARC FROM Catalogs WHERE ID=" & CatalogID, "")
         If String.IsNullOrEmpty(MARC) Then Return ""
 
-        Dim Record As MarcConverter = New MarcConverter
-        Dim m = Record.ConvertAsRecord(MARC, "^", "$", MarcConverter.MARCFORMAT.VELNEDOR)
+        Dim Converter As MarcConverter = New MarcConverter
+        Dim m = Converter.ConvertAsRecord(MARC, "^", "$", MarcConverter.MARCFORMAT.VELNEDOR)
         If m Is Nothing Then Return ""
 
         Dim UpdateCols As New CTwoArraylist
         Dim Leader As New RecordFactory.ListLeader
         MarcConverter.SetLeaderValue(Leader, False, WorksheetID)
 
-        Dim MARCLOC As String = Record.ConvertAsMARC(Leader, m, MarcConverter.MARCFORMAT.LOC, WorksheetID)
+        Dim MARCLOC As String = Converter.ConvertAsMARC(Leader, m, MarcConverter.MARCFORMAT.LOC, WorksheetID)
 
         UpdateCols.Clear()
         UpdateCols.Add("MARC_LOC", MARCLOC)
