@@ -463,9 +463,9 @@ Partial Public Class Form1
                         marcData.Add(marcDF)
 
                         ' Field 300, catatan fisik
-                        Dim marcFtitle_11 As String = ""
-                        Dim marcFpub_11_ As String = ""
-                        Dim marcFIdent_11_ As String = ""
+                        Dim Fisik300a As String = ""
+                        Dim Fisik300b As String = ""
+                        Dim Fisik300c As String = ""
                         ' The physical description follows the "extent : details ; size" pattern,
                         ' split into $a, $b and $c.
                         If Not String.IsNullOrEmpty(strKatLengkap) Then
@@ -473,7 +473,7 @@ Partial Public Class Form1
                             Dim idxpos2 As Integer = strKatLengkap.IndexOf(";")
 
                             If idxpos1 = -1 Then
-                                marcFtitle_11 = strKatLengkap
+                                Fisik300a = strKatLengkap
                             Else
                                 If idxpos1 <> 0 Then
                                     ' This drops the character just before the first colon, on the
@@ -481,7 +481,7 @@ Partial Public Class Form1
                                     ' 21 cm" the result is "xii, 250 hlm.". A colon at position 0
                                     ' is guarded above, so Substring is never asked for a negative
                                     ' length.
-                                    marcFtitle_11 = strKatLengkap.Substring(0, idxpos1 - 1)
+                                    Fisik300a = strKatLengkap.Substring(0, idxpos1 - 1)
                                 End If
                             End If
 
@@ -489,24 +489,24 @@ Partial Public Class Form1
                                 ' This keeps the colon and semicolon themselves. In the example it
                                 ' yields ": ilus. ;". With no ";" after the ":", there is no match
                                 ' and $b stays empty.
-                                marcFpub_11_ = Regex.Match(strKatLengkap, "\:(.*?)\;").Value.Trim
+                                Fisik300b = Regex.Match(strKatLengkap, "\:(.*?)\;").Value.Trim
                             End If
 
                             If idxpos2 <> -1 Then
                                 ' Every lazy "text up to : or ;" match is removed, so only the
                                 ' text after the last such mark remains. In the example that is
                                 ' "21 cm", which becomes $c.
-                                marcFIdent_11_ = Regex.Replace(strKatLengkap, "(.*?)[:;]", "").Trim
+                                Fisik300c = Regex.Replace(strKatLengkap, "(.*?)[:;]", "").Trim
                             End If
 
-                            If Not String.IsNullOrWhiteSpace(marcFtitle_11) Then
-                                marcFtitle_11 = "$a " & marcFtitle_11
+                            If Not String.IsNullOrWhiteSpace(Fisik300a) Then
+                                Fisik300a = "$a " & Fisik300a
                             End If
-                            If Not String.IsNullOrWhiteSpace(marcFpub_11_) Then
-                                marcFpub_11_ = " $b " & marcFpub_11_
+                            If Not String.IsNullOrWhiteSpace(Fisik300b) Then
+                                Fisik300b = " $b " & Fisik300b
                             End If
-                            If Not String.IsNullOrWhiteSpace(marcFIdent_11_) Then
-                                marcFIdent_11_ = " $c " & marcFIdent_11_
+                            If Not String.IsNullOrWhiteSpace(Fisik300c) Then
+                                Fisik300c = " $c " & Fisik300c
                             End If
 
                             marcDF = New MARC.VariableField
@@ -516,7 +516,7 @@ Partial Public Class Form1
                             marcDF.Fixed = False
                             marcDF.Indicator1 = "#"
                             marcDF.Indicator2 = "#"
-                            marcDF.Value = MARC.Util.CollapseSpaces((marcFtitle_11 & marcFpub_11_ & marcFIdent_11_).Trim)
+                            marcDF.Value = MARC.Util.CollapseSpaces((Fisik300a & Fisik300b & Fisik300c).Trim)
                             marcDF.Length = marcDF.Value.Length
                             marcDF.DataFields = CreateDataField("300", marcDF.Value)
                             marcData.Add(marcDF)
