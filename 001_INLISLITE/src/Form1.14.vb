@@ -29,8 +29,8 @@ Partial Public Class Form1
         ' read. An unknown name leaves the column out instead of failing the row.
         Dim htUsers As Hashtable = CCommand.ExecDataReaderHT("SELECT LOWER(UserName),ID FROM users")
 
-        Dim act3 As New CTwoArraylist
-        Dim act1 As New CTwoArraylist
+        Dim Values As New CTwoArraylist
+        Dim Parameters As New CTwoArraylist
 
         Dim count = dt.Rows.Count
         Dim inserted = 0
@@ -74,12 +74,12 @@ Partial Public Class Form1
                 Dim UpdateTerminal As String = dt.Rows(nRow).Item("UpdateTerminal").ToString
 
                 Dim Check As String
-                act1.Clear()
-                act1.Add("ID", ID)
+                Parameters.Clear()
+                Parameters.Add("ID", ID)
                 ' An ID that already exists in the target counts as skipped, not as an error.
                 ' Continue For jumps past the status update at the bottom, so the update is
                 ' repeated here.
-                Check = CCommand.ExecScalarWithParameter(act1, "SELECT ID FROM requestcatalog WHERE ID = " & CConnection.ParameterSymbol & "ID", "")
+                Check = CCommand.ExecScalarWithParameter(Parameters, "SELECT ID FROM requestcatalog WHERE ID = " & CConnection.ParameterSymbol & "ID", "")
                 If Not String.IsNullOrEmpty(Check) Then
                     skipped += 1
                     lbStatus.Text = "Tabel : requestcatalog. " & (nRow + 1).ToString("N0") & " of " & count.ToString("N0") & ". Inserted : " & inserted.ToString("N0") & ". Skipped : " & skipped.ToString("N0") & ". Error : " & err.ToString("N0")
@@ -95,62 +95,62 @@ Partial Public Class Form1
                     Continue For
                 End If
 
-                act1.Clear()
-                act1.Add("MemberNo", MemberNo)
+                Parameters.Clear()
+                Parameters.Add("MemberNo", MemberNo)
                 ' The member is looked up in the target by the member number from the source's
                 ' MemberID column. Members must already be migrated, or MemberID is left out of
                 ' the insert.
-                Dim MemberID As String = CCommand.ExecScalarWithParameter(act1, "SELECT ID FROM members WHERE MemberNo = " & CConnection.ParameterSymbol & "MemberNo", "")
+                Dim MemberID As String = CCommand.ExecScalarWithParameter(Parameters, "SELECT ID FROM members WHERE MemberNo = " & CConnection.ParameterSymbol & "MemberNo", "")
 
-                act3.Clear()
-                act3.Add("ID", ID)
-                act3.Add("Type", RequestType)
-                act3.Add("Title", Title)
-                act3.Add("Subject", Subject)
-                act3.Add("Author", Author)
-                act3.Add("PublishLocation", PublishLocation)
-                act3.Add("PublishYear", PublishYear)
-                act3.Add("Publisher", Publisher)
-                act3.Add("Comments", Comments)
+                Values.Clear()
+                Values.Add("ID", ID)
+                Values.Add("Type", RequestType)
+                Values.Add("Title", Title)
+                Values.Add("Subject", Subject)
+                Values.Add("Author", Author)
+                Values.Add("PublishLocation", PublishLocation)
+                Values.Add("PublishYear", PublishYear)
+                Values.Add("Publisher", Publisher)
+                Values.Add("Comments", Comments)
                 ' Empty values are left out of the insert rather than sent as empty strings.
                 If Not String.IsNullOrEmpty(MemberID) Then
-                    act3.Add("MemberID", MemberID)
+                    Values.Add("MemberID", MemberID)
                 End If
-                act3.Add("CallNumber", CallNumber)
-                act3.Add("ControlNumber", ControlNumber)
+                Values.Add("CallNumber", CallNumber)
+                Values.Add("ControlNumber", ControlNumber)
                 If Not String.IsNullOrEmpty(DateRequest) Then
-                    act3.Add("DateRequest", DateRequest)
+                    Values.Add("DateRequest", DateRequest)
                 End If
-                act3.Add("Status", Status)
-                act3.Add("WorksheetID", WorksheetID)
+                Values.Add("Status", Status)
+                Values.Add("WorksheetID", WorksheetID)
                 If Not String.IsNullOrEmpty(CreateBy) Then
                     ' The Hashtable indexer returns Nothing for a missing key. The inner check
                     ' uses that to skip names with no target user.
                     If htUsers(CreateBy) IsNot Nothing Then
-                        act3.Add("CreateBy", htUsers(CreateBy))
+                        Values.Add("CreateBy", htUsers(CreateBy))
                     End If
                 End If
                 If Not String.IsNullOrEmpty(CreateDate) Then
-                    act3.Add("CreateDate", CreateDate)
+                    Values.Add("CreateDate", CreateDate)
                 End If
                 If Not String.IsNullOrEmpty(CreateTerminal) Then
-                    act3.Add("CreateTerminal", CreateTerminal)
+                    Values.Add("CreateTerminal", CreateTerminal)
                 End If
                 If Not String.IsNullOrEmpty(UpdateBy) Then
                     If htUsers(UpdateBy) IsNot Nothing Then
-                        act3.Add("UpdateBy", htUsers(UpdateBy))
+                        Values.Add("UpdateBy", htUsers(UpdateBy))
                     End If
                 End If
                 If Not String.IsNullOrEmpty(UpdateDate) Then
-                    act3.Add("UpdateDate", UpdateDate)
+                    Values.Add("UpdateDate", UpdateDate)
                 End If
                 If Not String.IsNullOrEmpty(UpdateTerminal) Then
-                    act3.Add("UpdateTerminal", UpdateTerminal)
+                    Values.Add("UpdateTerminal", UpdateTerminal)
                 End If
 
                 ' A False return counts as an error but writes nothing to the log. Only exceptions
                 ' are logged.
-                Dim ret As Boolean = CCommand.ExecInsertOrUpdate("requestcatalog", act3, CCommand.InsertOrUpdate.Insert, "")
+                Dim ret As Boolean = CCommand.ExecInsertOrUpdate("requestcatalog", Values, CCommand.InsertOrUpdate.Insert, "")
                 If ret Then
                     inserted += 1
                 Else
@@ -243,8 +243,8 @@ Partial Public Class Form1
         ' Keys are lowercased user names, and CreateBy and UpdateBy are lowercased to match.
         Dim htUsers As Hashtable = CCommand.ExecDataReaderHT("SELECT LOWER(UserName),ID FROM users")
 
-        Dim act3 As New CTwoArraylist
-        Dim act1 As New CTwoArraylist
+        Dim Values As New CTwoArraylist
+        Dim Parameters As New CTwoArraylist
 
         Dim count = dt.Rows.Count
         Dim inserted = 0
@@ -279,11 +279,11 @@ Partial Public Class Form1
                 Dim UpdateTerminal As String = dt.Rows(nRow).Item("UpdateTerminal").ToString
 
                 Dim Check As String
-                act1.Clear()
-                act1.Add("ID", ID)
+                Parameters.Clear()
+                Parameters.Add("ID", ID)
                 ' An existing ID is counted as skipped. Continue For skips the status update at
                 ' the bottom, so it is repeated here.
-                Check = CCommand.ExecScalarWithParameter(act1, "SELECT ID FROM stockopname WHERE ID = " & CConnection.ParameterSymbol & "ID", "")
+                Check = CCommand.ExecScalarWithParameter(Parameters, "SELECT ID FROM stockopname WHERE ID = " & CConnection.ParameterSymbol & "ID", "")
                 If Not String.IsNullOrEmpty(Check) Then
                     skipped += 1
                     lbStatus.Text = "Tabel : stockopname. " & (nRow + 1).ToString("N0") & " of " & count.ToString("N0") & ". Inserted : " & inserted.ToString("N0") & ". Skipped : " & skipped.ToString("N0") & ". Error : " & err.ToString("N0")
@@ -295,41 +295,41 @@ Partial Public Class Form1
                     Continue For
                 End If
 
-                act3.Clear()
-                act3.Add("ID", ID)
-                act3.Add("ProjectName", ProjectName)
+                Values.Clear()
+                Values.Add("ID", ID)
+                Values.Add("ProjectName", ProjectName)
                 ' An empty TglMulai is left out of the insert instead of being sent as an empty
                 ' string.
                 If Not String.IsNullOrEmpty(TglMulai) Then
-                    act3.Add("TglMulai", TglMulai)
+                    Values.Add("TglMulai", TglMulai)
                 End If
-                act3.Add("Tahun", Tahun)
-                act3.Add("Koordinator", Koordinator)
-                act3.Add("Keterangan", Keterangan)
+                Values.Add("Tahun", Tahun)
+                Values.Add("Koordinator", Koordinator)
+                Values.Add("Keterangan", Keterangan)
                 If Not String.IsNullOrEmpty(CreateBy) Then
                     If htUsers(CreateBy) IsNot Nothing Then
-                        act3.Add("CreateBy", htUsers(CreateBy))
+                        Values.Add("CreateBy", htUsers(CreateBy))
                     End If
                 End If
                 If Not String.IsNullOrEmpty(CreateDate) Then
-                    act3.Add("CreateDate", CreateDate)
+                    Values.Add("CreateDate", CreateDate)
                 End If
                 If Not String.IsNullOrEmpty(CreateTerminal) Then
-                    act3.Add("CreateTerminal", CreateTerminal)
+                    Values.Add("CreateTerminal", CreateTerminal)
                 End If
                 If Not String.IsNullOrEmpty(UpdateBy) Then
                     If htUsers(UpdateBy) IsNot Nothing Then
-                        act3.Add("UpdateBy", htUsers(UpdateBy))
+                        Values.Add("UpdateBy", htUsers(UpdateBy))
                     End If
                 End If
                 If Not String.IsNullOrEmpty(UpdateDate) Then
-                    act3.Add("UpdateDate", UpdateDate)
+                    Values.Add("UpdateDate", UpdateDate)
                 End If
                 If Not String.IsNullOrEmpty(UpdateTerminal) Then
-                    act3.Add("UpdateTerminal", UpdateTerminal)
+                    Values.Add("UpdateTerminal", UpdateTerminal)
                 End If
 
-                Dim ret As Boolean = CCommand.ExecInsertOrUpdate("stockopname", act3, CCommand.InsertOrUpdate.Insert, "")
+                Dim ret As Boolean = CCommand.ExecInsertOrUpdate("stockopname", Values, CCommand.InsertOrUpdate.Insert, "")
                 If ret Then
                     inserted += 1
                 Else
@@ -387,8 +387,8 @@ Partial Public Class Form1
         Dim htCollectionRules As Hashtable = CCommand.ExecDataReaderHT("SELECT LOWER(Name),ID FROM collectionrules")
         Dim htUsers As Hashtable = CCommand.ExecDataReaderHT("SELECT LOWER(UserName),ID FROM users")
 
-        Dim act3 As New CTwoArraylist
-        Dim act1 As New CTwoArraylist
+        Dim Values As New CTwoArraylist
+        Dim Parameters As New CTwoArraylist
 
         Dim count = dt.Rows.Count
         Dim inserted = 0
@@ -427,11 +427,11 @@ Partial Public Class Form1
                 Dim UpdateTerminal As String = dt.Rows(nRow).Item("UpdateTerminal").ToString
 
                 Dim Check As String
-                act1.Clear()
-                act1.Add("ID", ID)
+                Parameters.Clear()
+                Parameters.Add("ID", ID)
                 ' An existing ID is counted as skipped, and the status update is repeated before
                 ' Continue For.
-                Check = CCommand.ExecScalarWithParameter(act1, "SELECT ID FROM stockopnamedetail WHERE ID = " & CConnection.ParameterSymbol & "ID", "")
+                Check = CCommand.ExecScalarWithParameter(Parameters, "SELECT ID FROM stockopnamedetail WHERE ID = " & CConnection.ParameterSymbol & "ID", "")
                 If Not String.IsNullOrEmpty(Check) Then
                     skipped += 1
                     lbStatus.Text = "Tabel : stockopnamedetail. " & (nRow + 1).ToString("N0") & " of " & count.ToString("N0") & ". Inserted : " & inserted.ToString("N0") & ". Skipped : " & skipped.ToString("N0") & ". Error : " & err.ToString("N0")
@@ -441,69 +441,69 @@ Partial Public Class Form1
                     Continue For
                 End If
 
-                act3.Clear()
-                act3.Add("ID", ID)
+                Values.Clear()
+                Values.Add("ID", ID)
                 ' StockOpnameID is copied unchanged. It only points at the right header if
                 ' MigrateStockOpnameHeader kept the header's source ID, which it does.
-                act3.Add("StockOpnameID", StockOpnameID)
-                act3.Add("CollectionID", CollectionID)
+                Values.Add("StockOpnameID", StockOpnameID)
+                Values.Add("CollectionID", CollectionID)
                 ' Only the location name is used. PrevLocationID from the source row is not
                 ' written, because IDs may differ between the two databases.
                 If Not String.IsNullOrEmpty(PrevLocationName) Then
                     If htLocations(PrevLocationName) IsNot Nothing Then
-                        act3.Add("PrevLocationID", htLocations(PrevLocationName))
+                        Values.Add("PrevLocationID", htLocations(PrevLocationName))
                     End If
                 End If
                 If Not String.IsNullOrEmpty(CurrentLocationName) Then
                     If htLocations(CurrentLocationName) IsNot Nothing Then
-                        act3.Add("CurrentLocationID", htLocations(CurrentLocationName))
+                        Values.Add("CurrentLocationID", htLocations(CurrentLocationName))
                     End If
                 End If
                 If Not String.IsNullOrEmpty(PrevCollectionStatus) Then
                     If htStatuss(PrevCollectionStatus) IsNot Nothing Then
-                        act3.Add("PrevStatusID", htStatuss(PrevCollectionStatus))
+                        Values.Add("PrevStatusID", htStatuss(PrevCollectionStatus))
                     End If
                 End If
                 If Not String.IsNullOrEmpty(CurrentCollectionStatus) Then
                     If htStatuss(CurrentCollectionStatus) IsNot Nothing Then
-                        act3.Add("CurrentStatusID", htStatuss(CurrentCollectionStatus))
+                        Values.Add("CurrentStatusID", htStatuss(CurrentCollectionStatus))
                     End If
                 End If
                 ' Collection rules are mapped by name in the same way as locations.
                 If Not String.IsNullOrEmpty(PrevCollectionRuleName) Then
                     If htCollectionRules(PrevCollectionRuleName) IsNot Nothing Then
-                        act3.Add("PrevCollectionRuleID", htCollectionRules(PrevCollectionRuleName))
+                        Values.Add("PrevCollectionRuleID", htCollectionRules(PrevCollectionRuleName))
                     End If
                 End If
                 If Not String.IsNullOrEmpty(CurrentCollectionRuleName) Then
                     If htCollectionRules(CurrentCollectionRuleName) IsNot Nothing Then
-                        act3.Add("CurrentCollectionRuleID", htCollectionRules(CurrentCollectionRuleName))
+                        Values.Add("CurrentCollectionRuleID", htCollectionRules(CurrentCollectionRuleName))
                     End If
                 End If
                 If Not String.IsNullOrEmpty(CreateBy) Then
                     If htUsers(CreateBy) IsNot Nothing Then
-                        act3.Add("CreateBy", htUsers(CreateBy))
+                        Values.Add("CreateBy", htUsers(CreateBy))
                     End If
                 End If
                 If Not String.IsNullOrEmpty(CreateDate) Then
-                    act3.Add("CreateDate", CreateDate)
+                    Values.Add("CreateDate", CreateDate)
                 End If
                 If Not String.IsNullOrEmpty(CreateTerminal) Then
-                    act3.Add("CreateTerminal", CreateTerminal)
+                    Values.Add("CreateTerminal", CreateTerminal)
                 End If
                 If Not String.IsNullOrEmpty(UpdateBy) Then
                     If htUsers(UpdateBy) IsNot Nothing Then
-                        act3.Add("UpdateBy", htUsers(UpdateBy))
+                        Values.Add("UpdateBy", htUsers(UpdateBy))
                     End If
                 End If
                 If Not String.IsNullOrEmpty(UpdateDate) Then
-                    act3.Add("UpdateDate", UpdateDate)
+                    Values.Add("UpdateDate", UpdateDate)
                 End If
                 If Not String.IsNullOrEmpty(UpdateTerminal) Then
-                    act3.Add("UpdateTerminal", UpdateTerminal)
+                    Values.Add("UpdateTerminal", UpdateTerminal)
                 End If
 
-                Dim ret As Boolean = CCommand.ExecInsertOrUpdate("stockopnamedetail", act3, CCommand.InsertOrUpdate.Insert, "")
+                Dim ret As Boolean = CCommand.ExecInsertOrUpdate("stockopnamedetail", Values, CCommand.InsertOrUpdate.Insert, "")
                 If ret Then
                     inserted += 1
                 Else
