@@ -235,8 +235,8 @@ Partial Public Class Form1
         Dim VALs As New CTwoArraylist
 
         Dim maxRows As Integer = dt.Rows.Count
-        Dim isExist As Integer = 0
-        Dim total As Integer = 0
+        Dim totalSkipped As Integer = 0
+        Dim totalInserted As Integer = 0
         Dim totalError As Integer = 0
 
         For i As Integer = 0 To maxRows - 1
@@ -270,10 +270,10 @@ Partial Public Class Form1
                 ' cbAppend says.
                 Dim currID As String = CCommand.ExecScalar("SELECT ID FROM collectionloans WHERE ID = " & ID, "")
                 If Not String.IsNullOrEmpty(currID) Then
-                    isExist += 1
+                    totalSkipped += 1
                     lbStatus.Text = "Tabel : collectionloans. " & (i + 1).ToString("N0") & " of " & _
-                                    maxRows.ToString("N0") & ". Inserted : " & total.ToString("N0") & _
-                                    ". Skipped : " & isExist.ToString("N0") & ". Error : " & totalError.ToString("N0")
+                                    maxRows.ToString("N0") & ". Inserted : " & totalInserted.ToString("N0") & _
+                                    ". Skipped : " & totalSkipped.ToString("N0") & ". Error : " & totalError.ToString("N0")
 
                     ' Row 50 of 200 gives 25. With zero rows the loop never runs, so there is no
                     ' division by zero.
@@ -311,7 +311,7 @@ Partial Public Class Form1
                 ' A false return counts as an error but does not stop the loop, unlike an
                 ' exception.
                 If CCommand.ExecInsertOrUpdate("collectionloans", VALs, CCommand.InsertOrUpdate.Insert, "") Then
-                    total += 1
+                    totalInserted += 1
                 Else
                     totalError += 1
                 End If
@@ -329,16 +329,16 @@ Partial Public Class Form1
             End Try
 
             lbStatus.Text = "Tabel : collectionloans. " & (i + 1).ToString("N0") & " of " & _
-                                    maxRows.ToString("N0") & ". Inserted : " & total.ToString("N0") & _
-                                    ". Skipped : " & isExist.ToString("N0") & ". Error : " & totalError.ToString("N0")
+                                    maxRows.ToString("N0") & ". Inserted : " & totalInserted.ToString("N0") & _
+                                    ". Skipped : " & totalSkipped.ToString("N0") & ". Error : " & totalError.ToString("N0")
 
             pbStatus.Value = CInt(((i + 1) / maxRows) * 100)
             lbStatus.Refresh()
             Application.DoEvents()
         Next
         AddLog("End migration collectionloans")
-        AddLog("collectionloans result. Inserted : " & total.ToString("N0") & _
-                ". Skipped : " & isExist.ToString("N0") & ". Error : " & totalError.ToString("N0"))
+        AddLog("collectionloans result. Inserted : " & totalInserted.ToString("N0") & _
+                ". Skipped : " & totalSkipped.ToString("N0") & ". Error : " & totalError.ToString("N0"))
     End Sub
 
     ''' <summary>
@@ -366,8 +366,8 @@ Partial Public Class Form1
         Dim VALs As New CTwoArraylist
 
         Dim maxRows As Integer = dt.Rows.Count
-        Dim isExist As Integer = 0
-        Dim total As Integer = 0
+        Dim totalSkipped As Integer = 0
+        Dim totalInserted As Integer = 0
         Dim totalError As Integer = 0
 
         For i As Integer = 0 To maxRows - 1
@@ -401,10 +401,10 @@ Partial Public Class Form1
                     ' item ID is copied. An empty LoanDate is compared as ''.
                     ID = CCommand.ExecScalar("SELECT CollectionLoan_id FROM collectionloanitems WHERE CollectionLoan_id = " & CollectionLoan_id & " AND LoanDate = '" & LoanDate & "' AND COLLECTION_ID = " & Collection_id, "")
                     If Not String.IsNullOrEmpty(ID) Then
-                        isExist += 1
+                        totalSkipped += 1
                         lbStatus.Text = "Tabel : collectionloanitems. " & (i + 1).ToString("N0") & " of " & _
-                                        maxRows.ToString("N0") & ". Inserted : " & total.ToString("N0") & _
-                                        ". Skipped : " & isExist.ToString("N0") & ". Error : " & totalError.ToString("N0")
+                                        maxRows.ToString("N0") & ". Inserted : " & totalInserted.ToString("N0") & _
+                                        ". Skipped : " & totalSkipped.ToString("N0") & ". Error : " & totalError.ToString("N0")
 
                         pbStatus.Value = CInt(((i + 1) / maxRows) * 100)
                         lbStatus.Refresh()
@@ -435,7 +435,7 @@ Partial Public Class Form1
                 If Not String.IsNullOrEmpty(UpdateTerminal) Then VALs.Add("UpdateTerminal", UpdateTerminal)
 
                 If CCommand.ExecInsertOrUpdate("collectionloanitems", VALs, CCommand.InsertOrUpdate.Insert, "") Then
-                    total += 1
+                    totalInserted += 1
                 Else
                     totalError += 1
                 End If
@@ -451,8 +451,8 @@ Partial Public Class Form1
             End Try
 
             lbStatus.Text = "Tabel : collectionloanitems. " & (i + 1).ToString("N0") & " of " & _
-                                    maxRows.ToString("N0") & ". Inserted : " & total.ToString("N0") & _
-                                    ". Skipped : " & isExist.ToString("N0") & ". Error : " & totalError.ToString("N0")
+                                    maxRows.ToString("N0") & ". Inserted : " & totalInserted.ToString("N0") & _
+                                    ". Skipped : " & totalSkipped.ToString("N0") & ". Error : " & totalError.ToString("N0")
 
             pbStatus.Value = CInt(((i + 1) / maxRows) * 100)
             lbStatus.Refresh()
@@ -460,8 +460,8 @@ Partial Public Class Form1
         Next
 
         AddLog("End migration collectionloanitems")
-        AddLog("collectionloanitems result. Inserted : " & total.ToString("N0") & _
-                ". Skipped : " & isExist.ToString("N0") & ". Error : " & totalError.ToString("N0"))
+        AddLog("collectionloanitems result. Inserted : " & totalInserted.ToString("N0") & _
+                ". Skipped : " & totalSkipped.ToString("N0") & ". Error : " & totalError.ToString("N0"))
     End Sub
 
     ''' <summary>
