@@ -338,7 +338,7 @@ Partial Public Class Form1
         Dim hTujuanKunjungan As Hashtable = CCommand.ExecDataReaderHT("SELECT LOWER(TujuanKunjungan),ID FROM tujuan_kunjungan")
 
         ' Group rows match their location by name against the target locations table.
-        Dim hLocationLibrary As Hashtable = CCommand.ExecDataReaderHT("SELECT LOWER(Name),ID FROM locations")
+        Dim hLocation As Hashtable = CCommand.ExecDataReaderHT("SELECT LOWER(Name),ID FROM locations")
         Dim hLocationLoan As Hashtable = CCommand.ExecDataReaderHT("SELECT LOWER(Name),ID FROM location_library")
 
         Dim valueArray As New CTwoArraylist
@@ -450,7 +450,7 @@ Partial Public Class Form1
                     If hLocationLoan(DefaultLocationLoan) IsNot Nothing Then valueArray.Add("LocationLoans_ID", hLocationLoan(DefaultLocationLoan))
                 End If
                 If Not String.IsNullOrEmpty(Location) Then
-                    If hLocationLibrary(Location) IsNot Nothing Then valueArray.Add("Location_ID", hLocationLibrary(Location))
+                    If hLocation(Location) IsNot Nothing Then valueArray.Add("Location_ID", hLocation(Location))
                 End If
                 If Not String.IsNullOrEmpty(CreateBy) Then
                     If hUsers(CreateBy) IsNot Nothing Then valueArray.Add("CreateBy", hUsers(CreateBy))
